@@ -1,0 +1,54 @@
+Partial Class frmShowLibrary
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents CreateSceneToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CopyToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents PasteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents DeleteToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripMenuItem3 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents RenameToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EditToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnUp As System.Windows.Forms.Button
+    Friend WithEvents ToolStripMenuItem4 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents EffectStartToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents EffectStopToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreateSequenceToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ImportAudiofileToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ListView2 As System.Windows.Forms.ListView
+    Friend WithEvents ToolStripMenuItem5 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents TabPage3 As System.Windows.Forms.TabPage
+    Friend WithEvents btnDiscovery As System.Windows.Forms.Button
+    Friend WithEvents Timer1 As System.Windows.Forms.Timer
+    Friend WithEvents chkIdentify As System.Windows.Forms.CheckBox
+    Friend WithEvents ToolStripMenuItem6 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents CreateDayplanToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreateWeekplanToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents CreateYearplanToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents btnGetSensorValues As System.Windows.Forms.Button
+    Friend WithEvents btnCheckDeviceExist As System.Windows.Forms.Button
+    Friend WithEvents lblCheckDevice As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents InputConnectorRow1 As VALMERA.InputConnectorRow
+    Friend WithEvents GroupBox1 As System.Windows.Forms.GroupBox
+    Friend WithEvents chkSub6 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSub3 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSub5 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSub2 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSub4 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkSub1 As System.Windows.Forms.CheckBox
+    Friend WithEvents chkWind As System.Windows.Forms.CheckBox
+    Friend WithEvents chkGrand As System.Windows.Forms.CheckBox
+    Friend WithEvents btnIdentifyOff As System.Windows.Forms.Button
+    Friend WithEvents btnIdentifyOn As System.Windows.Forms.Button
+    Friend WithEvents TV1 As System.Windows.Forms.TreeView
+    Friend WithEvents TabControl2 As System.Windows.Forms.TabControl
+    Friend WithEvents TabPage5 As System.Windows.Forms.TabPage
+    Friend WithEvents TabPage6 As System.Windows.Forms.TabPage
+    Friend WithEvents CM2 As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents ChangeRDMDMXAdressToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStrip1 As System.Windows.Forms.ToolStrip
+    Friend WithEvents ToolStripButton1 As System.Windows.Forms.ToolStripDropDownButton
+    Friend WithEvents IconsToolStripMenuItem As System.Windows.Forms.ToolStripMenuItem
+End Class
