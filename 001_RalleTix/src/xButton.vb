@@ -173,6 +173,13 @@ Public Class xButton
 
         If ShowMirrorLight Then
             If IsRounded Then
+                If CreateRoundet Then
+                    Dim D As Single = Math.Min(Me.Width, Me.Height) / 2
+                    RPathTop = New System.Drawing.Drawing2D.GraphicsPath : RPathBottom = New System.Drawing.Drawing2D.GraphicsPath
+                    RPathTop.AddArc(0, 0, D, D, 180, 90) : RPathTop.AddArc(Me.Width - D - 1, 0, D, D, 270, 90)
+                    RPathBottom.AddArc(Me.Width - D - 1, Me.Height - D - 1, D, D, 0, 90) : RPathBottom.AddArc(0, Me.Height - D - 1, D, D, 90, 90)
+                    CreateRoundet = False
+                End If
 
                 Dim myClipGraphic As New System.Drawing.Drawing2D.GraphicsPath
                 myClipGraphic.AddLines(RPathTop.PathPoints)

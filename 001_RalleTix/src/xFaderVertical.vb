@@ -20,6 +20,10 @@ Public Class xFaderVertical
     Private _Min As Integer = 0
     Private _Max As Integer = 255
     Private _Style As Integer = 0
+
+    Public Enum enStyle
+        MGS
+    End Enum
     Private _memPxY As Single
     Private CurrentPointer As Single
     Private IsHiLite As Boolean = False
