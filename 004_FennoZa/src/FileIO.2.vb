@@ -190,7 +190,7 @@ Partial Public Class FileIO
         For Each F As TFixture In lstFixture
             ObjectToXML(FixtureNode, F, True)
             Dim FixtureRess As String = F.FixtureRessourceFile
-            Dim SrcFile As New FileInfo(Path.Combine(ProjectPath.FullName, "used_fixtures\" & FixtureRess))
+            Dim SrcFile As New FileInfo(Path.Combine(ProjectPath.FullName, "used_fixtures", FixtureRess))
             Dim DestFile As New FileInfo(Path.Combine(MyTempPath.FullName, FixtureRess))
             Try
                 If DestFile.Exists = True Then

@@ -197,7 +197,7 @@ Partial Public Class FileIO
     ''' no image. Each call appends again, and GetPresetTypeImage returns the first match.
     ''' </summary>
     Public Shared Sub LoadPresetImages(ByVal ApplicationPath As DirectoryInfo)
-        Dim SourcePath As String = Path.Combine(ApplicationPath.FullName, "images\presets")
+        Dim SourcePath As String = Path.Combine(ApplicationPath.FullName, "images", "presets")
         Dim List() As String = System.Enum.GetNames(GetType(TPresetType))
         For Each item As String In List
             Dim F As New IO.FileInfo(Path.Combine(SourcePath, item & ".png"))
@@ -298,7 +298,7 @@ Partial Public Class FileIO
 #Region "Check Imagepresent"
                 ' The preview is read through Content now, because the extracted folder is deleted
                 ' in Finally.
-                Dim img As New IO.FileInfo(Path.Combine(DirectoryOfExportedFixture.FullName, "Images\" & Fixture.FixtureImage))
+                Dim img As New IO.FileInfo(Path.Combine(DirectoryOfExportedFixture.FullName, "Images", Fixture.FixtureImage))
                 If img.Exists Then
                     Fixture.TempPreviewImage = Content.GetImage(img.FullName, Fixture.FixtureImage)
                 End If

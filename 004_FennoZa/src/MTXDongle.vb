@@ -116,7 +116,7 @@ Public Class MTXDongle
     End Property
 
     Private Shared Function FindDongleNummer() As Short
-        Dim Result As [Short]
+        Dim Result As Short
         Dim MxKey(3) As Integer
         MxKey(0) = KEY1
         MxKey(1) = KEY2
@@ -206,7 +206,7 @@ Public Class MTXDongle
     ''' licence, 2 the variant, 3 and 4 the customer number, and 6 the sub number.
     ''' </summary>
     Public Shared Function GetDongleData() As Integer()
-        Dim Result As [Short]
+        Dim Result As Short
         Dim DongleID As Short
 
         Result = Init_MatrixAPI()

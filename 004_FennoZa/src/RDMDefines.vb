@@ -264,6 +264,9 @@ Public Class RDMDefines
         RX_SUBSTARTCODE = -26
         RX_CHECKSUM = -27
         COLLISION = -30
+        TX_OK = 0
+        TX_BROADCAST = 1
+        RX_BROADCAST = 2
     End Enum
 
     Public Enum DATA_TYPE_DEFINES

@@ -268,7 +268,7 @@ Laber1:
                                                     If FU.Temp_LastStartPatternGUID <> S.AggSceneGUID And S.AggSceneGUID <> "" Then
                                                         Dim Sc As TScene = PARENT.FindScene(PRJ, S.AggSceneGUID)
                                                         If Sc IsNot Nothing Then
-                                                            FadeMath.Scene_Execute("CONTROLDEVICE", ChannelList, AktTime, Sc, New TBlockTiming(Sc.InFadeTime, Sc.InDelayTime, False), New TFadeOptions, False)
+                                                            FadeMath.Scene_Execute("CONTROLDEVICE", ChannelList, AktTime, Sc, New TBlockTiming(Sc.InFadeTime, Sc.InDelayTime, False, 0, 0, 0, 0, 0), New TFadeOptions, False, 0)
                                                             FU.Temp_LastStartPatternGUID = S.AggSceneGUID
                                                             Exit For
                                                         End If
@@ -632,7 +632,7 @@ Laber1:
                                                 If FU.Temp_LastStartPatternGUID <> S.AggSceneGUID And S.AggSceneGUID <> "" Then
                                                     Dim Sc As TScene = PARENT.FindScene(PRJ, S.AggSceneGUID)
                                                     If Sc IsNot Nothing Then
-                                                        FadeMath.Scene_Execute("CONTROLDEVICE", ChannelList, AktTime, Sc, New TBlockTiming(Sc.InFadeTime, Sc.InDelayTime, False), New TFadeOptions, False)
+                                                        FadeMath.Scene_Execute("CONTROLDEVICE", ChannelList, AktTime, Sc, New TBlockTiming(Sc.InFadeTime, Sc.InDelayTime, False, 0, 0, 0, 0, 0), New TFadeOptions, False, 0)
                                                         FU.Temp_LastStartPatternGUID = S.AggSceneGUID
                                                         Exit For
                                                     End If

@@ -20,6 +20,8 @@ Public Class TProject
     Public Property ServerControl3DView As Boolean = False
     Public Property ServerControl3DViewIPAddress As String = "0.0.0.0"
     Public Property NumActiveFrames As Integer = 1
+    ' Highest DMX universe index (universes 0 to mAnzUniv), the 128 lines of the output.
+    Public Property mAnzUniv As Integer = 127
 
     Public Property PatchObjectList As New List(Of Object)   'of TFixture
     Public Property Layers As New List(Of TLayer)            'of TLayer 

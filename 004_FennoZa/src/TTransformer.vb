@@ -451,6 +451,23 @@ Partial Public Class TTransformer
   Partial Private Class TChannelThreads
     Public mThread As Threading.Thread
     Public CTransform As TChannelTransform
+    ''' <summary>
+    ''' Creates the worker and starts its thread in the background. The thread waits until the
+    ''' caller has set PRJ, then runs Compute, which waits for Begin.
+    ''' </summary>
+    Sub New(ByVal Parent As TTransformer)
+      CTransform = New TChannelTransform(Parent)
+      mThread = New Threading.Thread(AddressOf Run)
+      mThread.IsBackground = True
+      mThread.Start()
+    End Sub
+    Private Sub Run()
+      Do While CTransform.PRJ Is Nothing
+        If CTransform.ExitThread Then Exit Sub
+        Threading.Thread.Sleep(1)
+      Loop
+      CTransform.Compute()
+    End Sub
     Sub Dispose()
       CTransform.ExitThread = True
     End Sub

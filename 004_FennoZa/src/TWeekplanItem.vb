@@ -8,4 +8,17 @@ Public Class TWeekplanItem
     Public Function Clone()
         Return Me.MemberwiseClone
     End Function
+    ''' <summary>
+    ''' Same attributes as the time-planner file (FileIO WeekPlanItemToXML).
+    ''' </summary>
+    Public Sub ToXML(ByVal n As System.Xml.XmlNode)
+        xmlio.AddAttribute(n, "Weekdayname", Weekdayname)
+        xmlio.AddAttribute(n, "DayplanName", DayplanName)
+        xmlio.AddAttribute(n, "DayplanGUID", DayplanGUID)
+    End Sub
+    Public Sub FromXML(ByVal n As System.Xml.XmlNode)
+        xmlio.GetAttribute(n, "Weekdayname", Weekdayname)
+        xmlio.GetAttribute(n, "DayplanName", DayplanName)
+        xmlio.GetAttribute(n, "DayplanGUID", DayplanGUID)
+    End Sub
 End Class

@@ -37,6 +37,7 @@ Namespace LivePanel
 
         'zur Laufzeit haben die Controls einen Zustand (checked, unchecked)
         <Browsable(False)> Public Property Checked As Boolean = False   'for buttons
+        <Browsable(False)> Public Property Enabled As Boolean = True
         <Browsable(False)> Public Property LED_STATE As Boolean = False 'for LED control
         <Browsable(False)> Public Property DMX_Value As Integer = 0     'for gauge control
 

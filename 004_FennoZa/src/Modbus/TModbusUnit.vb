@@ -1,0 +1,23 @@
+Namespace Modbus
+    ''' <summary>
+    ''' One Modbus/TCP unit. OutStart..OutEnd and InpStart..InpEnd are the word registers it
+    ''' serves for outputs and inputs; IsMerker marks a unit whose registers are flags (markers).
+    ''' </summary>
+    Public Class TModbusUnit
+        Public Property UnitID As Integer = 1
+        Public Property Name As String = "Unit"
+        Public Property IP As String = "127.0.0.1"
+        Public Property Enabled As Boolean = True
+        Public Property OutStart As Integer = 0
+        Public Property OutEnd As Integer = 0
+        Public Property InpStart As Integer = 0
+        Public Property InpEnd As Integer = 0
+        Public Property IsMerker As Boolean = False
+
+        ''' <summary>
+        ''' Register images, word OutStart (InpStart) at index 0. Built by TModBus.Reorg.
+        ''' </summary>
+        Friend OutputWords() As UInt16
+        Friend InputWords() As UInt16
+    End Class
+End Namespace
