@@ -152,9 +152,9 @@ Public Class dradatoTimeline
             DownArea = 0
         End If
         FoundCueMarker = Nothing
-        ' Cues are picked only between the split and y = 178. A lower-area press outside that band
-        ' leaves FoundCueMarker Nothing, so the drag scrolls.
-        If DownArea = 1 And e.Y < 178 Then
+        ' Cues are picked only between the split and the bottom of the cue images (PaintCueMarker). A
+        ' lower-area press outside that band leaves FoundCueMarker Nothing, so the drag scrolls.
+        If DownArea = 1 And e.Y < Height * 0.65 + 25 Then
             Dim newMarker As dradatoTimeLineMarker = FindCueMarker(PixelToTime(e.X) + _TimeLeft)
             ' A plain click clears the selection, even on empty space. Shift adds to it and Ctrl
             ' toggles the marker that was hit.
