@@ -81,8 +81,10 @@ Partial Public Class FileIO
     ''' <param name="n">Datenstruktur</param>
     Private Shared Function LivePanelFromXML(ByVal n As XmlNode, ByVal ContentPath As DirectoryInfo) As LivePanel.TLivePanelPage
         Dim res As New LivePanel.TLivePanelPage
-        xmlio.GetAttribute(n, "Backcolor", res.Backcolor.ToArgb)
-        xmlio.GetAttribute(n, "Forecolor", res.Forecolor.ToArgb)
+        Dim bc As Integer = res.Backcolor.ToArgb, fc As Integer = res.Forecolor.ToArgb
+        xmlio.GetAttribute(n, "Backcolor", bc)
+        xmlio.GetAttribute(n, "Forecolor", fc)
+        res.Backcolor = Color.FromArgb(bc) : res.Forecolor = Color.FromArgb(fc)
         xmlio.GetAttribute(n, "GUID", res.GUID)
         xmlio.GetAttribute(n, "Name", res.Name)
         xmlio.GetAttribute(n, "ShowOnServer", res.ShowOnServer)
