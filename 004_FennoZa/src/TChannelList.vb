@@ -165,6 +165,8 @@ Public Class TChannelList
         End If
 
         If Not Fixture Is Nothing And Not [Parameter] Is Nothing And Not PFunction Is Nothing Then
+            ' The fade engine reads the function's parameter type (pan/tilt under Position).
+            PFunction.Temp_ParentParameter = [Parameter]
             ' Channels are 1-based within the fixture: a fixture at address 10 with Channel 3 maps
             ' to address 12.
             SetInfo(New DMXAddress(Fixture.DMXLine, Fixture.DMXAddress + PFunction.Channel - 1), ListByUID(UID))

@@ -16,8 +16,9 @@ Public Class TFXPreset
         lstValues.Clear()
         For i As Integer = 0 To NumItemsPerEffect - 1
             ' Spreads the 500 samples evenly over the scene's items, e.g. with 11 items sample 250
-            ' gives Int(10/499*250) = 5. With one item, every sample copies item 0.
-            Dim FXIndex As Integer = Int((mScene.Items.Count - 1) / (NumItemsPerEffect - 1) * i)
+            ' gives Int(10*250/499) = 5; multiplying first keeps the last sample on the last item.
+            ' With one item, every sample copies item 0.
+            Dim FXIndex As Integer = Int((mScene.Items.Count - 1) * i / (NumItemsPerEffect - 1))
             Dim aItem As TSceneItem = CType(mScene.Items(FXIndex).Clone, TSceneItem)
 
             Dim newItem As TSceneItem = CType(aItem.Clone, TSceneItem)
@@ -46,8 +47,8 @@ Public Class TFXPreset
 
         For i As Integer = 0 To Resolution - 1
             ' Resolution must be at least 2. With Resolution 100, bar 99 reads sample
-            ' Int(499/99*99) = 499.
-            Dim aItem As Integer = Int((NumItemsPerEffect - 1) / (Resolution - 1) * i)
+            ' Int(499*99/99) = 499.
+            Dim aItem As Integer = Int((NumItemsPerEffect - 1) * i / (Resolution - 1))
             Dim step1 As TSceneItem = lstValues(aItem)
 
             If FirstRun = True Then lstValues(aItem).TempWinkelCounter = 0
@@ -82,7 +83,7 @@ Public Class TFXPreset
     Public Sub Compute(ByVal items As List(Of TSceneItem))
         If items.Count > 1 Then
             For i As Integer = 0 To items.Count - 1
-                Dim idxFrom As Integer = Int((NumItemsPerEffect - 1) / (items.Count - 1) * i)
+                Dim idxFrom As Integer = Int((NumItemsPerEffect - 1) * i / (items.Count - 1))
                 Dim UID As Integer = items(i).UID
                 Dim SelectionIndex As Integer = items(i).SelectionIndex
 
