@@ -170,8 +170,7 @@ Public Class NetworkUDPConnection
         ' Siehe ob Daten vorhanden sind
         Do
             If NetClient.Available > 0 Then
-                ' ReDim bounds are inclusive, so the array holds one byte more than Available.
-                ReDim b(NetClient.Available)
+                ReDim b(NetClient.Available - 1)
                 NetClient.Receive(b)
                 Return b
             End If
@@ -213,7 +212,7 @@ Public Class NetworkUDPConnection
                     If Available > 8192 Then Available = 8192
 
                     If Available > 0 Then
-                        ReDim buffer(Available)
+                        ReDim buffer(Available - 1)
 
                         args.SetBuffer(buffer, 0, buffer.Length)
 

@@ -21,6 +21,8 @@ Public Class TArtNet
     Public Property CHECK_SENDARTNET As Boolean
     Public Property CHECK_RECEIVEARTNET As Boolean
     Public Property MaxReceiveUniverse As Integer
+    ''' <summary>Where Node_SendPollReply sends the poll reply: broadcast unless the caller sets another address.</summary>
+    Public Property PollReplyAddress As IPAddress = IPAddress.Broadcast
     Public ReadOnly Property IsOpen As Boolean
         Get
             Return _IsOpen
@@ -404,7 +406,7 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
 
 
             If NetClient Is Nothing = False Then
-                Dim ipEndPoint As New System.Net.IPEndPoint(IPAddress.Broadcast, 6454)
+                Dim ipEndPoint As New System.Net.IPEndPoint(PollReplyAddress, 6454)
                 byteCountSend = NetClient.Send(X, X.Length, ipEndPoint)
             End If
         Catch ex As Exception

@@ -32,7 +32,7 @@ Public Class MIDIOutputPort
             Win32API.midiOutGetDevCaps(DevID, Info, Marshal.SizeOf(Info))
 
             ' Open it
-            Opened = Not (Win32API.midiOutOpen(hDev, DevID, 0, 0, 0))
+            Opened = (Win32API.midiOutOpen(hDev, DevID, 0, 0, 0) = 0)
         Catch
         End Try
     End Sub
@@ -66,7 +66,7 @@ Public Class MIDIOutputPort
             Dim Info As New MIDIOUTCAPS
 
             ' Get MIDI out capabilities
-            Win32API.midiOutGetDevCaps(DevID, Info, Len(Info))
+            Win32API.midiOutGetDevCaps(DevID, Info, Marshal.SizeOf(Info))
 
             Return Info.Label
         End Get
@@ -117,7 +117,7 @@ Public Class MIDIInputPort
             ' The delegate is kept in a field so it stays alive while winmm keeps calling it. A
             ' delegate that is only passed inline could be collected.
             MyDelegate = AddressOf Me.MidiInProc
-            Me.Opened = Not (Win32API.midiInOpen(hDev, DevID, MyDelegate, 0, Win32API.CALLBACK_FUNCTION) = 0)
+            Me.Opened = (Win32API.midiInOpen(hDev, DevID, MyDelegate, 0, Win32API.CALLBACK_FUNCTION) = 0)
 
             ' Input starts only when a handle came back; a nonzero hDev converts to True.
             If Me.hDev Then
@@ -151,7 +151,7 @@ Public Class MIDIInputPort
             Dim Info As New MIDIINCAPS
 
             ' Get MIDI in capabilities
-            Win32API.midiInGetDevCaps(DevID, Info, Len(Info))
+            Win32API.midiInGetDevCaps(DevID, Info, Marshal.SizeOf(Info))
 
             Return Info.Label
         End Get

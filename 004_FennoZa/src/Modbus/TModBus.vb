@@ -1,10 +1,16 @@
+Imports System.Net.Sockets
+
 Namespace Modbus
     ''' <summary>
     ''' The Modbus I/O of a project: its units and the output and input channels. Write puts a
     ''' channel value into the output registers of its unit, Read takes an input register value
-    ''' for a DMX input address. The register images are what is exchanged with the units.
+    ''' for a DMX input address. The register images are what is exchanged with the units over
+    ''' Modbus/TCP (port 502, unit identifier UnitID): output words are written to the unit's
+    ''' holding registers with function 16, input words read with function 3. Bits (QX, IX) are
+    ''' bits of those words, so a bit output writes its whole word.
     ''' </summary>
     Public Class TModBus
+        Public Const ModbusTcpPort As Integer = 502
         Public Property ModbusOutputEnabled As Boolean = False
         Public Property ModbusInputEnabled As Boolean = False
         Public Property Units As New List(Of TModbusUnit)
@@ -25,6 +31,8 @@ Namespace Modbus
                 If Not _UnitsByID.ContainsKey(U.UnitID) Then _UnitsByID.Add(U.UnitID, U)
                 ReDim U.OutputWords(Math.Max(0, U.OutEnd - U.OutStart))
                 ReDim U.InputWords(Math.Max(0, U.InpEnd - U.InpStart))
+                U.UnitWords = Enumerable.Repeat(-1, U.OutputWords.Length).ToArray
+                Disconnect(U)
             Next
             _OutputsByUID = New Dictionary(Of Integer, List(Of TModbusOutputChannel))
             For Each O As TModbusOutputChannel In Outputs
@@ -42,6 +50,7 @@ Namespace Modbus
         ''' Puts Value of channel UID into every output mapped to it. QX sets the bit when Value is
         ''' above 0, QW writes the value to the word, QD to the low word and clears the high word.
         ''' Nothing happens while outputs are disabled or for words outside the unit's range.
+        ''' A changed word is written to the unit at once.
         ''' </summary>
         Public Sub Write(ByVal UID As Integer, ByVal Value As Byte)
             If Not ModbusOutputEnabled Then Exit Sub
@@ -62,7 +71,81 @@ Namespace Modbus
                         U.OutputWords(W) = Value
                         If W + 1 <= U.OutputWords.Length - 1 Then U.OutputWords(W + 1) = 0
                 End Select
+                SendWords(U, W, If(O.OP = TModbusOutputOperators.QD, Math.Min(2, U.OutputWords.Length - W), 1))
             Next
+        End Sub
+
+        ''' <summary>
+        ''' Writes image words W..W+Count-1 to the unit (function 16) unless the unit already
+        ''' confirmed these values.
+        ''' </summary>
+        Private Sub SendWords(ByVal U As TModbusUnit, ByVal W As Integer, ByVal Count As Integer)
+            Dim Changed As Boolean = False
+            Dim Pdu As New List(Of Byte) From {16, CByte((U.OutStart + W) >> 8 And 255), CByte((U.OutStart + W) And 255), 0, CByte(Count), CByte(Count * 2)}
+            For K As Integer = W To W + Count - 1
+                If U.UnitWords(K) <> U.OutputWords(K) Then Changed = True
+                Pdu.AddRange({CByte(U.OutputWords(K) >> 8), CByte(U.OutputWords(K) And 255)})
+            Next
+            If Not Changed OrElse Exchange(U, Pdu.ToArray) Is Nothing Then Exit Sub
+            For K As Integer = W To W + Count - 1
+                U.UnitWords(K) = U.OutputWords(K)
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Sends one request PDU to the unit in an MBAP frame and returns the reply PDU, or
+        ''' Nothing when the unit cannot be reached or answers with an exception. A failed
+        ''' connect is retried at the earliest one second later.
+        ''' </summary>
+        Private Function Exchange(ByVal U As TModbusUnit, ByVal Pdu() As Byte) As Byte()
+            SyncLock U
+                Try
+                    If U.Link Is Nothing Then
+                        If Now < U.NextConnect Then Return Nothing
+                        Dim C As New TcpClient()
+                        If Not C.ConnectAsync(U.IP, ModbusTcpPort).Wait(200) Then
+                            C.Close()
+                            U.NextConnect = Now.AddSeconds(1)
+                            Return Nothing
+                        End If
+                        C.NoDelay = True
+                        C.ReceiveTimeout = 1000
+                        U.Link = C
+                    End If
+                    _TransactionID = (_TransactionID + 1) And &HFFFF
+                    Dim Frame As New List(Of Byte) From {CByte(_TransactionID >> 8), CByte(_TransactionID And 255), 0, 0, CByte((Pdu.Length + 1) >> 8), CByte((Pdu.Length + 1) And 255), CByte(U.UnitID And 255)}
+                    Frame.AddRange(Pdu)
+                    Dim S As NetworkStream = U.Link.GetStream()
+                    S.Write(Frame.ToArray, 0, Frame.Count)
+                    Dim Head() As Byte = ReadExactly(S, 7)
+                    Dim Reply() As Byte = ReadExactly(S, (Head(4) * 256 + Head(5)) - 1)
+                    If Reply(0) <> Pdu(0) Then Return Nothing
+                    Return Reply
+                Catch
+                    Disconnect(U)
+                    U.NextConnect = Now.AddSeconds(1)
+                    Return Nothing
+                End Try
+            End SyncLock
+        End Function
+        Private _TransactionID As Integer = 0
+
+        Private Shared Function ReadExactly(ByVal S As NetworkStream, ByVal Count As Integer) As Byte()
+            Dim B(Count - 1) As Byte
+            Dim Got As Integer = 0
+            While Got < Count
+                Dim N As Integer = S.Read(B, Got, Count - Got)
+                If N <= 0 Then Throw New IO.EndOfStreamException()
+                Got += N
+            End While
+            Return B
+        End Function
+
+        Private Shared Sub Disconnect(ByVal U As TModbusUnit)
+            SyncLock U
+                If U.Link IsNot Nothing Then U.Link.Close()
+                U.Link = Nothing
+            End SyncLock
         End Sub
 
         ''' <summary>
@@ -77,6 +160,9 @@ Namespace Modbus
             If Not _UnitsByID.TryGetValue(I.UnitID, U) OrElse Not U.Enabled OrElse U.InputWords Is Nothing Then Return 0
             Dim W As Integer = I.Word - U.InpStart
             If W < 0 Or W > U.InputWords.Length - 1 Then Return 0
+            ' The word is read from the unit (function 3); without a reply the last value read stays.
+            Dim Reply() As Byte = Exchange(U, New Byte() {3, CByte(I.Word >> 8 And 255), CByte(I.Word And 255), 0, 1})
+            If Reply IsNot Nothing AndAlso Reply.Length >= 4 Then U.InputWords(W) = CUShort(Reply(2) * 256 + Reply(3))
             Select Case I.OP
                 Case TModbusInputOperators.IX
                     If (U.InputWords(W) And CUShort(1 << (I.Bit And 15))) <> 0 Then Return 255 Else Return 0
@@ -87,10 +173,12 @@ Namespace Modbus
         End Function
 
         ''' <summary>
-        ''' Stops the exchange: the register images are dropped until the next Reorg.
+        ''' Stops the exchange: the links to the units are closed and the register images are
+        ''' dropped until the next Reorg.
         ''' </summary>
         Public Sub Close()
             For Each U As TModbusUnit In Units
+                Disconnect(U)
                 U.OutputWords = Nothing
                 U.InputWords = Nothing
             Next

@@ -19,5 +19,12 @@ Namespace Modbus
         ''' </summary>
         Friend OutputWords() As UInt16
         Friend InputWords() As UInt16
+        ''' <summary>
+        ''' The Modbus/TCP link to the unit (opened on the first exchange), the output words the
+        ''' unit has confirmed (-1: not yet), and the earliest time of the next connect after a failed one.
+        ''' </summary>
+        Friend Link As Net.Sockets.TcpClient
+        Friend UnitWords() As Integer
+        Friend NextConnect As Date
     End Class
 End Namespace
