@@ -57,7 +57,7 @@ Module FixtureLibrary
 
         Next
         'Temporäre Dateien löschen:
-        Dim TempPath As String = IO.Path.GetTempPath() & "RentelinTempData\"
+        Dim TempPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "RentelinTempData")
         Dim tmpdir As New IO.DirectoryInfo(TempPath)
         Try
             ' If the temp folder does not exist, Delete throws and its message is shown.

@@ -228,12 +228,12 @@ Public Class TEngine
 				' its stored end values.
 				stage2 = DirectCast(FX.Clone, TEffect_Scene)
 				stage2.GUID = Guid.NewGuid.ToString
-				For Each val In stage2.Values
-					Dim func As TWPSFunction = Me._ChannelList.PFunction(val.UID)
+				For Each slotVal In stage2.Values
+					Dim func As FennoZa.TFunction = Me._ChannelList.PFunction(slotVal.UID)
 					If func IsNot Nothing Then
 						' Scales Home by about 1/255 to get the end value, e.g. Home 255 gives 1.0
 						' and Home 128 gives about 0.502.
-						val.ValueEnd = (0.003921569 * func.Home)
+						slotVal.ValueEnd = (0.003921569 * func.Home)
 					End If
 				Next
 				Me._FadeMath.StartEffect(OnTime, stage2, OverwriteFade)
@@ -243,10 +243,10 @@ Public Class TEngine
 
 	Public Sub ReorgAfterLoad(PathProject As IO.DirectoryInfo)
 #Region " für jeden Slot die neue Adresse holen "
-		For Each fix In Me._ChannelList.ListPatchedFixtures
-			For Each param As FennoZa.TParameter In fix.Parameters
+		For Each fixt In Me._ChannelList.ListPatchedFixtures
+			For Each param As FennoZa.TParameter In fixt.Parameters
 				For Each func As FennoZa.TFunction In param.Functions
-					Me._ChannelList.SetInfo(func.UID, fix, param, func)
+					Me._ChannelList.SetInfo(func.UID, fixt, param, func)
 				Next
 			Next
 		Next

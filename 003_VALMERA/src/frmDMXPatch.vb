@@ -383,7 +383,7 @@ Public Class frmDMXPatch
 
         Dim CH = New DMXAddress(AktDMXLine, DMXBuffer)
         If CH.IsValid = True Then
-            Return Common.ENGINE.CHANNELLIST.Item(CH)
+            Return Common.ENGINE.CHANNELLIST.Fixture(CH)
         Else
             Return Nothing
         End If

@@ -138,7 +138,7 @@ Public Class frmDayplan
 
                 Dim TDI As New TDayplanItem
                 TDI.ContentGUID = EF.GUID
-                TDI.EventName = Left(EF.Name, Len(EF.Name) - 4)
+                TDI.EventName = Strings.Left(EF.Name, Len(EF.Name) - 4)
                 TDI.StartBy = New TimeCode(CurrentTimeSek, 25).ToString
                 TDI.Lenght = EF.Lenght
                 TDI.Selected = True

@@ -246,7 +246,7 @@ Public Class frmMain
 
 
     Private Sub StoreChangesToolStripMenuItem_Click(sender As System.Object, e As System.EventArgs) Handles StoreChangesToolStripMenuItem.Click
-        If Project_Save() = False Then Exit Sub
+        If Common.Project_Save() = False Then Exit Sub
         ShowProjectName()
     End Sub
 
@@ -272,8 +272,8 @@ Public Class frmMain
         ' Fixture links are cleared before the device list, so no fixture keeps a device that is
         ' gone from the project.
         For Each Agr In PROJECT.Aggregats
-            For Each fix In Agr.TempListFixtures
-                fix.RDM_Devices.Clear()
+            For Each fixt In Agr.TempListFixtures
+                fixt.RDM_Devices.Clear()
             Next
         Next
         PROJECT.RDMDevices.Clear()
@@ -285,8 +285,8 @@ Public Class frmMain
         If MsgBox("Remove all RDM <-> Fixture connections?", vbQuestion Or vbYesNo) <> MsgBoxResult.Yes Then Exit Sub
 
         For Each Agr In PROJECT.Aggregats
-            For Each fix In Agr.TempListFixtures
-                fix.RDM_Devices.Clear()
+            For Each fixt In Agr.TempListFixtures
+                fixt.RDM_Devices.Clear()
             Next
         Next
         ' Devices are kept; only the link on both sides is emptied.
@@ -303,9 +303,9 @@ Public Class frmMain
 
         Dim list As New List(Of TFixture)
         For Each Agr In PROJECT.Aggregats
-            For Each fix In Agr.TempListFixtures
-                If fix.RDM_Devices.Count > 0 Then
-                    list.Add(fix)
+            For Each fixt In Agr.TempListFixtures
+                If fixt.RDM_Devices.Count > 0 Then
+                    list.Add(fixt)
                 End If
             Next
         Next
@@ -363,9 +363,9 @@ Public Class frmMain
 
         Dim list As New List(Of TFixture)
         For Each Agr In PROJECT.Aggregats
-            For Each fix In Agr.TempListFixtures
-                If fix.RDM_Devices.Count > 0 Then
-                    list.Add(fix)
+            For Each fixt In Agr.TempListFixtures
+                If fixt.RDM_Devices.Count > 0 Then
+                    list.Add(fixt)
                 End If
             Next
         Next

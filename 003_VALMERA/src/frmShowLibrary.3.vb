@@ -57,7 +57,7 @@ Partial Public Class frmShowLibrary
                                 Dim audioEffect As TEffect_Audio = CurrentE
                                 MsgBox("Audio file removed! Project is updated.", MsgBoxStyle.Question)
                                 IO.File.Delete(audioEffect.AudioFilename)
-                                Project_Save()
+                                Common.Project_Save()
                             Else
                                 If MsgBox("One other object is also linked to the audio file. The audio file will not deleted!", MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
                                     IsSuccess = False
@@ -70,7 +70,7 @@ Partial Public Class frmShowLibrary
                                 Dim wdsEffect As TEffect_WDSFile = CurrentE
                                 MsgBox("WDS-File file removed! Project is updated.", MsgBoxStyle.Question)
                                 IO.File.Delete(wdsEffect.Filename)
-                                Project_Save()
+                                Common.Project_Save()
                             Else
                                 If MsgBox("One other object is also linked to the wds file. The wds file will not deleted!", MsgBoxStyle.Question) <> MsgBoxResult.Yes Then
                                     IsSuccess = False

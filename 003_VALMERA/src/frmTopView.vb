@@ -568,22 +568,22 @@ Public Class frmTopView
                     Dim FuncAddr As FennoZa.DMXAddress = Common.ENGINE.CHANNELLIST.GetDMXAddress(Func.UID)
                     Dim FuncValue As Single = Common.ENGINE.OUTPUTBUFFER.Value(FuncAddr)
 
-                    If Func.FunctionType = FennoZa.TFunctionTypes.ColorR Then R = 255 * FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.ColorG Then G = 255 * FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.ColorB Then B = 255 * FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Red Then R = 255 * FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Green Then G = 255 * FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Blue Then B = 255 * FuncValue
 
                     ' CMY functions are subtractive: full cyan removes all red.
                     If Func.FunctionType = FennoZa.TFunctionTypes.CYAN Then R = 255 - (255 * FuncValue)
                     If Func.FunctionType = FennoZa.TFunctionTypes.MAGENTA Then G = 255 - (255 * FuncValue)
                     If Func.FunctionType = FennoZa.TFunctionTypes.YELLOW Then B = 255 - (255 * FuncValue)
 
-                    If Func.FunctionType = FennoZa.TFunctionTypes.PumpOnOff Then PumpOnOff = FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.PumpSpeedMinus Then PumpSpeed = FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.ValveOpenClose Then Valve = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.OnOff Then PumpOnOff = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Speed Then PumpSpeed = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Valve Then Valve = FuncValue
 
-                    If Func.FunctionType = FennoZa.TFunctionTypes.LIGHTSDIMMER Then OutputMultiplyer = FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.PanCoarse Then Pan = FuncValue
-                    If Func.FunctionType = FennoZa.TFunctionTypes.TiltCoarse Then Tilt = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Dimmer Then OutputMultiplyer = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Pan Then Pan = FuncValue
+                    If Func.FunctionType = FennoZa.TFunctionTypes.Tilt Then Tilt = FuncValue
 
                 Next
             Next
@@ -1068,8 +1068,8 @@ Public Class frmTopView
         NewDO.DigitalOutputID = Nr - 1
         Common.PROJECT.Aggregats.Add(NewDO)
 
-        Dim NewPar As New FennoZa.TParameter(FennoZa.TParameterFunction.Intensity)
-        Dim NewFunc As New FennoZa.TFunction(1, TFunctionTypes.PumpOnOff, 0)
+        Dim NewPar As New FennoZa.TParameter(FennoZa.TParameterFunction.PumpControl)
+        Dim NewFunc As New FennoZa.TFunction(1, TFunctionTypes.OnOff, 0)
         NewPar.Functions.Add(NewFunc)
 
         NewFix.Parameters.Add(NewPar)
@@ -1082,9 +1082,9 @@ Public Class frmTopView
         NewDO.LayerGUID = Common.ENGINE.AktLayer.GUID
         NewDO.ShowPumpOnOff = True
 
-        Dim Pr_On As New FennoZa.TPreset("On", FennoZa.TPresetType.ON, &HFF, &HFF)
-        Dim Pr_ROff As New FennoZa.TPreset("Remanent Off", FennoZa.TPresetType.RemanentOff, 30, 30)
-        Dim Pr_Off As New FennoZa.TPreset("Off", FennoZa.TPresetType.OFF, 0, 0)
+        Dim Pr_On As New FennoZa.TPreset("On", FennoZa.TPresetType.ptPumpOn, &HFF, &HFF)
+        Dim Pr_ROff As New FennoZa.TPreset("Remanent Off", FennoZa.TPresetType.ptOffHold, 30, 30)
+        Dim Pr_Off As New FennoZa.TPreset("Off", FennoZa.TPresetType.ptPumpOff, 0, 0)
 
         NewFunc.Presets.Add(Pr_On)
         NewFunc.Presets.Add(Pr_ROff)

@@ -150,5 +150,29 @@ Namespace My
                 Me("LastLoad6") = value
             End Set
         End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.1")>  _
+        Public Property WECS_LocalIP() As String
+            Get
+                Return CType(Me("WECS_LocalIP"),String)
+            End Get
+            Set
+                Me("WECS_LocalIP") = value
+            End Set
+        End Property
+        
+        <Global.System.Configuration.UserScopedSettingAttribute(),  _
+         Global.System.Diagnostics.DebuggerNonUserCodeAttribute(),  _
+         Global.System.Configuration.DefaultSettingValueAttribute("127.0.0.2")>  _
+        Public Property WECS_ControllerIP() As String
+            Get
+                Return CType(Me("WECS_ControllerIP"),String)
+            End Get
+            Set
+                Me("WECS_ControllerIP") = value
+            End Set
+        End Property
     End Class
 End Namespace
