@@ -79,6 +79,8 @@ Partial Public Class frmProgrammer
     End Sub
 
     Private Sub rbUnit_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbDMX.CheckedChanged, rbPercent.CheckedChanged
+        ' Also raised inside InitializeComponent, before the buttons are listed.
+        If lstChannelButton Is Nothing Then Exit Sub
         ShowFunctionButtons()
         ShowCurrentValues()
     End Sub
