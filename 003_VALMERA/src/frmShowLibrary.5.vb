@@ -11,7 +11,8 @@ Partial Public Class frmShowLibrary
     Private MastersLock As Boolean = False
 
     ''' <summary>
-    ''' The virtual master each master check box stands for.
+    ''' The virtual master each master check box stands for: the eight masters of the export's
+    ''' master table (TExportStreamWECS.CreateMasters), so Sub master 5 and 6 are the masters 7 and 8.
     ''' </summary>
     Private Function MasterOfCheckBox(ByVal chk As CheckBox) As VirtualMasterDefines
         If chk Is chkGrand Then Return VirtualMasterDefines.vNano_Grandmaster
@@ -20,8 +21,8 @@ Partial Public Class frmShowLibrary
         If chk Is chkSub2 Then Return VirtualMasterDefines.vNano_Submaster_2
         If chk Is chkSub3 Then Return VirtualMasterDefines.vNano_Submaster_3
         If chk Is chkSub4 Then Return VirtualMasterDefines.vNano_Submaster_4
-        If chk Is chkSub5 Then Return VirtualMasterDefines.Virtualmaster_9
-        If chk Is chkSub6 Then Return VirtualMasterDefines.Virtualmaster_10
+        If chk Is chkSub5 Then Return VirtualMasterDefines.vNano_Windprofile_2
+        If chk Is chkSub6 Then Return VirtualMasterDefines.vNano_Windprofile_3
         Return VirtualMasterDefines.None
     End Function
 
@@ -63,7 +64,6 @@ Partial Public Class frmShowLibrary
                 For Each F As TFunction In fnList
                     If FunctionHasMaster(F, M) Then countSet += 1
                 Next
-                chk.ThreeState = True
                 If fnList.Count = 0 Or countSet = 0 Then
                     chk.CheckState = CheckState.Unchecked
                 ElseIf countSet = fnList.Count Then

@@ -545,11 +545,11 @@ Partial Public Class frmShowLibrary
         '
         resources.ApplyResources(Me, "$this")
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.Controls.Add(Me.btnEnhancedChannelProps)
+        Me.TabPage2.Controls.Add(Me.btnEnhancedChannelProps)
         Me.Controls.Add(Me.pnScreen)
-        Me.Controls.Add(Me.btnCheckDeviceExist)
-        Me.Controls.Add(Me.chkIdentify)
-        Me.Controls.Add(Me.btnGetSensorValues)
+        Me.TabPage3.Controls.Add(Me.btnCheckDeviceExist)
+        Me.TabPage3.Controls.Add(Me.chkIdentify)
+        Me.TabPage3.Controls.Add(Me.btnGetSensorValues)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.SizableToolWindow
         Me.KeyPreview = True
         Me.Name = "frmShowLibrary"
