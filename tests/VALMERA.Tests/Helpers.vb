@@ -32,3 +32,42 @@ Friend Module Program
     End Function
 
 End Module
+
+''' <summary>
+''' Answers the next frmInputBox with a queued text (OK), and the next file dialog (Mono's
+''' CommonDialog form "DialogForm") with a queued file name (Open), while anything is queued.
+''' </summary>
+Friend Module Typing
+
+    Friend ReadOnly Texts As New Queue(Of String)
+    Friend ReadOnly Files As New Queue(Of String)
+    Private WithEvents TypeTimer As Timer
+
+    Friend Sub Say(ByVal ParamArray Answers() As String)
+        For Each a As String In Answers
+            Texts.Enqueue(a)
+        Next
+        If TypeTimer Is Nothing Then TypeTimer = New Timer With {.Interval = 50, .Enabled = True}
+    End Sub
+
+    Friend Sub Pick(ByVal FileName As String)
+        Files.Enqueue(FileName)
+        If TypeTimer Is Nothing Then TypeTimer = New Timer With {.Interval = 50, .Enabled = True}
+    End Sub
+
+    Private Sub TypeTimer_Tick(sender As Object, e As EventArgs) Handles TypeTimer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If Not f.Modal Then Continue For
+            If TypeOf f Is frmInputBox AndAlso Texts.Count > 0 Then
+                DirectCast(f, frmInputBox).Textbox1.Text = Texts.Dequeue()
+                f.DialogResult = DialogResult.OK
+            ElseIf f.GetType.Name = "DialogForm" AndAlso Files.Count > 0 Then
+                Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+                Dim dlg As Object = f.GetType.GetField("owner", Flags).GetValue(f)
+                CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(dlg), ComboBox).Text = Files.Dequeue()
+                CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(dlg), Button).PerformClick()
+            End If
+        Next
+    End Sub
+
+End Module
