@@ -113,6 +113,7 @@ Public Class TDradatoNetworkConnection
             UDP.Client.SetSocketOption(System.Net.Sockets.SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
 
             UDP.Client.Bind(New IPEndPoint(MyLocalIP, Port))
+            StartReceive()
 
             Return True
 

@@ -173,7 +173,7 @@ Public Class TNetwork
         If Connection Is Nothing Then Exit Sub
         Try
             For Each ip As String In PollAddresses
-                Connection.SendMessage(MyLocalIP, ip, TDradatoNetworkConnection.PaketTypeDefines.Poll, New List(Of Byte), True)
+                Connection.SendMessage(MyLocalIP, ip, TDradatoNetworkConnection.PaketTypeDefines.Poll, New List(Of Byte))
             Next
 
             Dim T As Double = _Engine.SYSTIME
@@ -244,6 +244,8 @@ Public Class TNetwork
                     OnCommandReply(Data)
                 Case TDradatoNetworkConnection.PaketTypeDefines.GetSensorValueReply
                     OnSensorValueReply(Data)
+                Case TDradatoNetworkConnection.PaketTypeDefines.DiscShortMessageReply
+                    OnDiscShortMessageReply(Data)
             End Select
         Catch ex As Exception
         End Try
@@ -306,6 +308,28 @@ Public Class TNetwork
     End Sub
 
     ''' <summary>
+    ''' Short message reply payload: UID (6), sub-device (2), found 0/1, start address and
+    ''' footprint (UInt16 little-endian each), personality, personality count, identify 0/1. The
+    ''' project's RDM device with that UID and sub-device takes them and its online state.
+    ''' </summary>
+    Private Sub OnDiscShortMessageReply(ByVal Data As List(Of Byte))
+        If Data.Count < 9 Or Common.PROJECT Is Nothing Then Exit Sub
+        Dim uid As String = BytesToUID(Data, 0)
+        Dim subID As Integer = Data(6) + Data(7) * 256
+        For Each dev As RDMDevice In Common.PROJECT.RDMDevices.ToArray
+            If dev.UniqueID.ToLower = uid And dev.SubDeviceID = subID Then
+                dev.State_Online = (Data(8) <> 0)
+                If Data.Count >= 16 And dev.State_Online Then
+                    dev.DeviceInformations.DMXStartAddress = Data(9) + Data(10) * 256
+                    dev.DeviceInformations.DMXFootprint = Data(11) + Data(12) * 256
+                    dev.DeviceInformations.DMXPersonality = Data(13) & " / " & Data(14)
+                    dev.IsIdentify = (Data(15) <> 0)
+                End If
+            End If
+        Next
+    End Sub
+
+    ''' <summary>
     ''' Forgets an earlier reply of this type, so WaitReply only sees a new one.
     ''' </summary>
     Friend Sub ClearReply(ByVal Type As TDradatoNetworkConnection.PaketTypeDefines)
@@ -343,7 +367,7 @@ Public Class TNetwork
         If ip = "" Then Return Nothing
         Dim replyType As TDradatoNetworkConnection.PaketTypeDefines = CType(CShort((CInt(Type) And &HFF00) Or &HFF), TDradatoNetworkConnection.PaketTypeDefines)
         ClearReply(replyType)
-        If Not Connection.SendMessage(MyLocalIP, ip, Type, Data, True) Then Return Nothing
+        If Not Connection.SendMessage(MyLocalIP, ip, Type, Data) Then Return Nothing
         Return WaitReply(replyType, TimeoutMs)
     End Function
 #End Region
@@ -368,7 +392,7 @@ Public Class TNetwork
     ''' </summary>
     Public Sub RouteRDMCommand(ByVal DMXLine As Integer, ByVal SendBytes As List(Of Byte), ByRef ReceiveBytes As List(Of Byte), ByRef StatusResult As Integer)
         ReceiveBytes = SendAndReceive_RdmPaket(DMXLine, SendBytes)
-        If ReceiveBytes Is Nothing OrElse ReceiveBytes.Count = 0 Then StatusResult = -1
+        If ReceiveBytes Is Nothing OrElse ReceiveBytes.Count = 0 Then StatusResult = -1 Else StatusResult = ReceiveBytes.Count
     End Sub
 #End Region
 

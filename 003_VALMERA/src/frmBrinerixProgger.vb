@@ -43,8 +43,8 @@ Public Class frmBrinerixProgger
 
             LowByte = rest
 
-            ' Upper bound 512 gives 513 bytes; everything after index 11 stays zero.
-            Dim dataArray(512) As Byte
+            ' Upper bound 511 gives 512 bytes, one DMX line; everything after index 11 stays zero.
+            Dim dataArray(511) As Byte
 
             ' Serial goes lowest byte first, then value low byte before high byte.
             dataArray(0) = LowByte

@@ -355,7 +355,7 @@ Namespace WecsController
         ''' is looked for on every line. Replies start with the same UID and sub-device bytes:
         '''  DiscShortMessageReply: + [found 0/1][start address UInt16 LE][footprint UInt16 LE][personality][personality count][identify 0/1]
         '''  GetSensorDefinitionReply: + [found 0/1] + the RDM SENSOR_DEFINITION data (number, type, unit, prefix, range min/max, normal min/max as Int16 big-endian, record support, description)
-        '''  GetSensorValueReply: + [found 0/1] + the RDM SENSOR_VALUE data (number, present, lowest, highest, recorded as Int16 big-endian)
+        '''  GetSensorValueReply: + the RDM SENSOR_VALUE data (number, present, lowest, highest, recorded as Int16 big-endian), as TNetwork reads it; nothing more when not found
         '''  IdentifyReply: + [identify 0/1][number of devices switched]; UID FF.FF.FF.FF.FF.FF means all devices.
         ''' </summary>
         Private Function HandleByUid(ByVal type As Short, ByVal payload As Byte(), ByVal dmx As Func(Of Integer, Byte), ByRef note As String) As Byte()
@@ -402,9 +402,8 @@ Namespace WecsController
                     note = uidText & " sensor " & extra & ": " & If(ok, """" & dev.Sensors(extra).Description & """", "not found")
                 Case WecsControllerStandIn.GetSensorValue
                     Dim ok As Boolean = found AndAlso extra < dev.Sensors.Count
-                    r.Add(If(ok, CByte(1), CByte(0)))
                     If ok Then r.AddRange(SensorValueData(dev, extra, dmx))
-                    note = uidText & " sensor " & extra & ": " & If(ok, SensorValueText(r.Skip(9).ToArray()), "not found")
+                    note = uidText & " sensor " & extra & ": " & If(ok, SensorValueText(r.Skip(8).ToArray()), "not found")
             End Select
             Return r.ToArray()
         End Function

@@ -60,9 +60,7 @@ Namespace WecsController
         Public Const CMD_SETVOLUME As Byte = &H19
         Public Const CMD_GETTIMEPLANERSTATE As Byte = &H1A
 
-        ' Controller type numbers sent in PollReply. No code of the program defines their values
-        ' (TNetwork.WECSTYPES is missing); these are the stand-in's numbering and TNetwork.WECSTYPES
-        ' is to use the same.
+        ' Controller type numbers sent in PollReply, as TNetwork.WECSTYPES numbers them.
         Public Const TYPE_WECS512 As Short = 1
         Public Const TYPE_WECS1024 As Short = 2
         Public Const TYPE_WECS512_Rentelin As Short = 3
@@ -95,7 +93,7 @@ Namespace WecsController
         Public Property DeviceName As String = "WECS-II-STANDIN"
         ''' <summary>Type number sent in PollReply (TYPE_...).</summary>
         Public Property DeviceType As Short = TYPE_WECS1024
-        ''' <summary>Number of DMX channels the controller drives (512 or 1024), sent in PollReply.</summary>
+        ''' <summary>Number of DMX channels the controller drives (512 or 1024): what ReceiveDMX returns by default.</summary>
         Public Property ChannelCount As Short = 1024
         ''' <summary>
         ''' The controller's show folder (its "sdcard"). When set, RUN accepts only a show whose file
@@ -409,13 +407,12 @@ Namespace WecsController
         End Sub
 
         ''' <summary>
-        ''' PollReply payload: 0-1 type Int16 LE, 2-3 channel count Int16 LE, then the device name in
-        ''' ASCII ending with a zero byte.
+        ''' PollReply payload as TNetwork reads it: byte 0 the type (TNetwork.WECSTYPES), then the
+        ''' device name in ASCII ending with a zero byte.
         ''' </summary>
         Private Function BuildPollReply() As Byte()
             Dim d As New List(Of Byte)
-            d.AddRange(BitConverter.GetBytes(DeviceType))
-            d.AddRange(BitConverter.GetBytes(ChannelCount))
+            d.Add(CByte(DeviceType And 255))
             d.AddRange(System.Text.Encoding.ASCII.GetBytes(DeviceName))
             d.Add(0)
             Return d.ToArray()
