@@ -32,3 +32,41 @@ Friend Module Program
     End Function
 
 End Module
+
+''' <summary>
+''' The controller stand-in on its own loopback address, with the program's connection opened on
+''' another (set through My.Settings as a user does), so other runs on 127.0.0.1/2 do not interfere.
+''' </summary>
+Friend Module Controller
+
+    Friend Const LocalIP As String = "127.0.6.1"
+    Friend Const ControllerIP As String = "127.0.6.2"
+    Friend StandIn As WecsController.WecsControllerStandIn
+
+    Friend Sub Start()
+        Program.Start()
+        If StandIn Is Nothing Then
+            StandIn = New WecsController.WecsControllerStandIn
+            StandIn.Start(ControllerIP)
+            VALMERA.My.Settings.WECS_LocalIP = LocalIP
+            VALMERA.My.Settings.WECS_ControllerIP = ControllerIP
+            ENGINE.Network.Close()
+            ENGINE.Network.Begin()
+        End If
+        Assert.True(WaitFor(Function() ENGINE.Network.AvaiableWECS_IP = ControllerIP, 5000))
+    End Sub
+
+    ''' <summary>
+    ''' Pumps the UI (timers) until the condition holds or the time is up.
+    ''' </summary>
+    Friend Function WaitFor(ByVal Condition As Func(Of Boolean), ByVal TimeoutMs As Integer) As Boolean
+        Dim sw As Stopwatch = Stopwatch.StartNew
+        Do
+            If Condition() Then Return True
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop While sw.ElapsedMilliseconds < TimeoutMs
+        Return Condition()
+    End Function
+
+End Module
