@@ -394,6 +394,26 @@ Public Class TNetwork
         ReceiveBytes = SendAndReceive_RdmPaket(DMXLine, SendBytes)
         If ReceiveBytes Is Nothing OrElse ReceiveBytes.Count = 0 Then StatusResult = -1 Else StatusResult = ReceiveBytes.Count
     End Sub
+
+    ''' <summary>
+    ''' Handler for RDMTools.RDM_DISCOVERY: one DISC_UNIQUE_BRANCH through the controller's
+    ''' Discovery packet (payload: DMX line, RDM frame). The controller searches the branch itself
+    ''' and replies line, result, count n, then n UIDs; StatusResult is n * 6 (the UIDs' bytes from
+    ''' offset 3, as RDMTools reads them), 0 for none, -10 (end the search) when no reply came.
+    ''' </summary>
+    Public Sub RouteRDMDiscovery(ByVal DMXLine As Integer, ByVal SendBytes As List(Of Byte), ByRef ReceiveBytes As List(Of Byte), ByRef StatusResult As Integer)
+        Dim payload As New List(Of Byte)
+        payload.Add(CByte(DMXLine And &HFF))
+        payload.AddRange(SendBytes)
+        Dim r As List(Of Byte) = SendAndWait(TDradatoNetworkConnection.PaketTypeDefines.Discovery, payload)
+        If r Is Nothing Then
+            ReceiveBytes = New List(Of Byte)
+            StatusResult = -10
+        Else
+            ReceiveBytes = r
+            StatusResult = If(r.Count >= 3, r(2) * 6, 0)
+        End If
+    End Sub
 #End Region
 
 #Region "Helpers"

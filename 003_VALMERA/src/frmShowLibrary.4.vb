@@ -115,7 +115,7 @@ Partial Public Class frmShowLibrary
         End If
     End Sub
 
-    Private Sub TabControl1_TabIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.TabIndexChanged
+    Private Sub TabControl1_TabIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
         If chkIdentify.Checked = False And OneOrMoreInIdentify = True Then
             ENGINE.Network.WecsRDM.SetIdentify("ff.ff.ff.ff.ff.ff", 0, 0)
             OneOrMoreInIdentify = False
