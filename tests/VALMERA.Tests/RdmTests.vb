@@ -152,10 +152,30 @@ Public Class RdmTests
     End Sub
 
     <Fact>
-    Public Sub P10_LinksRemovedThenDevicesDeleted()
+    Public Sub P10_DeviceDroppedOnGroupIsLinked_LinksRemoved_DevicesDeleted()
         Discover()
         Dim pump As RDMDevice = Device("7F.F0.00.00.00.01")
-        Dim F As TFixture = LinkedFixture(pump, 1)
+        Dim F As New TFixture With {.DMXLine = 0, .DMXAddress = 1}
+        Dim Agg As New TWPSAggregat With {.LayerGUID = ENGINE.AktLayer.GUID, .Left = -100000, .Top = -100000, .Width = 200000, .Height = 200000}
+        Agg.TempListFixtures.Add(F)
+        PROJECT.Aggregats.Add(Agg)
+
+        ' Dropped on the group in the Topview; the fixture picked in the list.
+        Dim pDraw As Control = Screens.GetScreen(Screens.ScreenTypes.TopView).Controls.Find("pDraw", True)(0)
+        Dim t As New Timer With {.Interval = 50}
+        AddHandler t.Tick, Sub()
+                               For Each f1 As frmGetFromList In Application.OpenForms.OfType(Of frmGetFromList).ToList
+                                   f1.ListBox1.SelectedIndex = 0
+                                   f1.bOK.PerformClick()
+                               Next
+                           End Sub
+        t.Start()
+        Dim drop As New DragEventArgs(New DataObject(pump), 0, 10, 10, DragDropEffects.Move Or DragDropEffects.Link, DragDropEffects.Move)
+        pDraw.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(pDraw, {drop})
+        t.Dispose()
+        Assert.Same(pump, F.RDM_Devices.Single)
+        Assert.Equal(F.FixGUID, pump.ConnectedFixtureGUID)
+
         Program.Answers("MessageBoxForm") = DialogResult.Yes
         Try
             MainForm.RemoveAllRDMDeviceConnectionsToolStripMenuItem.PerformClick()
