@@ -60,8 +60,8 @@ Module FixtureLibrary
         Dim TempPath As String = IO.Path.Combine(IO.Path.GetTempPath(), "RentelinTempData")
         Dim tmpdir As New IO.DirectoryInfo(TempPath)
         Try
-            ' If the temp folder does not exist, Delete throws and its message is shown.
-            tmpdir.Delete(True)
+            ' A temp folder that does not exist (a fresh machine) needs no clean-up.
+            If tmpdir.Exists Then tmpdir.Delete(True)
         Catch ex As Exception
             MsgBox(ex.Message.ToString)
         End Try
