@@ -669,8 +669,11 @@ Public Class frmMain
     ''' </summary>
     Private Sub LivePanel_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles LivePanel.MouseDown
         If PROJECT Is Nothing Then Exit Sub
-        lpx = e.X
-        lpy = e.Y
+        ' The press is read from the cursor: Mono hands a press on a disabled object (all objects
+        ' in edit mode) to the panel with the object's own coordinates.
+        Dim pt As Point = LivePanel.PointToClient(MousePosition)
+        lpx = pt.X
+        lpy = pt.Y
 
         FoundLPO = Nothing
         Select Case EditMode
@@ -684,7 +687,7 @@ Public Class frmMain
 
                     Dim fo As TLivePanelBaseControl = Nothing
                     Dim fe As Integer
-                    If FindObject(e.X, e.Y, fo, fe) Then
+                    If FindObject(lpx, lpy, fo, fe) Then
                         FoundLPO = fo
                         FoundEck = fe
                         If fo IsNot Nothing Then fo.Selected = True
