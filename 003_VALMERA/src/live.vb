@@ -363,6 +363,13 @@ Public Class TLivePanelPicture
         MyBase.FromXML(n)
 
         xmlio.GetAttribute(n, "PictureFilename", Me.PictureFilename)
+        ' The picture is read as Add Picture reads it: a clone, so the file is not kept locked.
+        Try
+            Dim FromImage As Image = Image.FromFile(Me.PictureFilename)
+            Me.VisibleObject.BackgroundImage = CType(FromImage.Clone(), Image)
+            FromImage.Dispose()
+        Catch ex As Exception
+        End Try
         Me.VisibleObject.Left = CInt(Me.Left)
         Me.VisibleObject.Top = CInt(Me.Top)
         Me.VisibleObject.Width = CInt(Me.Width)
