@@ -77,7 +77,7 @@ Public Class LiveScriptHelpTests
     End Sub
 
     <Fact>
-    Public Sub P27_RunModePressSendsRunAndReleaseAbort()
+    Public Sub P27_RunModePressSendsRunReleaseAbortAndScheduleEnableTimeplaner()
         Program.Start()
         ' Addresses of its own, so that no other controller stand-in on 127.0.0.2 answers instead.
         Dim st As VALMERA.My.MySettings = VALMERA.My.Settings
@@ -112,6 +112,15 @@ Public Class LiveScriptHelpTests
                     Threading.Thread.Sleep(50)
                 Loop
                 Assert.Equal("", wecs.CurrentShow)
+
+                ' "Schedule enable": the check box's new state goes out on MouseUp
+                MainForm.chkTimeplanerEnabled.Checked = True
+                GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(MainForm.chkTimeplanerEnabled, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+                sw.Restart()
+                Do While Not wecs.TimePlanerEnabled And sw.ElapsedMilliseconds < 3000
+                    Threading.Thread.Sleep(50)
+                Loop
+                Assert.True(wecs.TimePlanerEnabled)
             End Using
         Finally
             st.WECS_LocalIP = oldLocal : st.WECS_ControllerIP = oldController
