@@ -213,6 +213,8 @@ Public Class MTXDongle
         DongleID = DongleNummer
         Dim Data(8) As Integer
         Result = Dongle_ReadData(UserCode, Data(0), Data.Length, DongleNummer, DNG_Port)
+        ' A failed read (negative result, e.g. no dongle) gives Nothing, so ReadPatch refuses.
+        If Result < 0 Then Return Nothing
         Return Data
     End Function
 
@@ -404,7 +406,7 @@ Public Class MTXDongle
         Static buf As Integer
         memory = 0
         For i = 0 To 3
-            buf = Buffer1(i) + Buffer2(i) + memory
+            buf = CInt(Buffer1(i)) + Buffer2(i) + memory
             Result(i) = buf And 255
             memory = buf \ 256
         Next
@@ -427,7 +429,7 @@ Public Class MTXDongle
         Static buf As Integer
         memory = 0
         For i = 0 To 3
-            buf = Buffer1(i) - Buffer2(i) - memory
+            buf = CInt(Buffer1(i)) - Buffer2(i) - memory
             If buf < 0 Then
                 buf += 256
                 memory = 1

@@ -51,7 +51,7 @@ Public Class TDMXStream
 				ls.AddRange(mData)
 				Dim DmxData As Byte() = ls.ToArray
 				If FStream IsNot Nothing Then
-					FStream.Write(DmxData, 0, DmxData.Length - 1)
+					FStream.Write(DmxData, 0, DmxData.Length)
 				End If
 
 			End If
@@ -301,7 +301,7 @@ Public Class TDMXStream
 						End If
 
 						If LastPosition >= 0 And LastPosition < FStream.Length - (NumBytes - 1) Then
-							FStream.Position = LastPosition + NumBytes * 2
+							FStream.Position = LastPosition
 							FStream.Read(mData, 0, mData.Length)
 						End If
 					End If

@@ -181,9 +181,9 @@ Public Class TStreamingShowWriter
         Dim tmpList As New List(Of Byte)
         Dim frameData() As Byte, frameNumber() As Byte
 
-        ' All 128 entries and their SendBytes must be set; a missing one throws, and WriteShow
-        ' returns False.
+        ' Universes the transformer left unset (Nothing) carry no data.
         For ptr As Integer = 0 To 127
+            If Data(ptr) Is Nothing Then Continue For
             tmpList.AddRange(Data(ptr).SendBytes.ToArray)
             Data(ptr).SendBytes.Clear()
         Next

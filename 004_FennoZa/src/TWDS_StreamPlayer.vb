@@ -183,7 +183,7 @@ Partial Public Class TWDS_StreamPlayer
             streamLen = BitConverter.ToInt16(lenbytes, 4)
 
             'Divide by 1000 to get seconds
-            streamTime = streamLength / 1000.0F
+            streamTime = streamLength / 1000.0R
 
             t = streamTime
             streamCount = streamLen
