@@ -35,6 +35,9 @@ Module Common
         End If
         If Not diL.Exists Then
             diL.Create()
+            ' A new library starts with the fixtures shipped in the program's library folder.
+            Dim diShipped As New IO.DirectoryInfo(IO.Path.Combine(Application.StartupPath, "library"))
+            If diShipped.Exists Then Tools.CopyFolder(diShipped, diL)
         End If
         If Not diP.Exists Then
             diP.Create()

@@ -98,6 +98,7 @@ Public Class TWPSAggregat
         FennoZa.xmlio.AddAttribute(n, "ShowValve", ShowValve)
         FennoZa.xmlio.AddAttribute(n, "ShowPanTilt", ShowPanTilt)
         FennoZa.xmlio.AddAttribute(n, "IsDigitalOutput", IsDigitalOutput)
+        FennoZa.xmlio.AddAttribute(n, "DigitalOutputID", DigitalOutputID)
 
         ' Membership is stored as a fixtures node with one entry element holding each guid.
         Dim Nx As Xml.XmlNode = FennoZa.xmlio.AddNode(n, "fixtures")
@@ -123,6 +124,7 @@ Public Class TWPSAggregat
         FennoZa.xmlio.GetAttribute(n, "ShowValve", ShowValve)
         FennoZa.xmlio.GetAttribute(n, "ShowPanTilt", ShowPanTilt)
         FennoZa.xmlio.GetAttribute(n, "IsDigitalOutput", IsDigitalOutput)
+        FennoZa.xmlio.GetAttribute(n, "DigitalOutputID", DigitalOutputID)
 
         Dim Nx As Xml.XmlNode = FennoZa.xmlio.GetNode(n, "fixtures")
         If Not Nx Is Nothing Then

@@ -566,7 +566,7 @@ Public Class frmPatchWizzard
     Private Sub Button10_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button10.Click
         pnMain.Controls.Clear()
         pnMain.Controls.Add(pn1)
-        pn3.Dock = DockStyle.Fill
+        pn1.Dock = DockStyle.Fill
     End Sub
 
     Private Sub Button9_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button9.Click
@@ -578,6 +578,6 @@ Public Class frmPatchWizzard
     Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         pnMain.Controls.Clear()
         pnMain.Controls.Add(pn2)
-        pn3.Dock = DockStyle.Fill
+        pn2.Dock = DockStyle.Fill
     End Sub
 End Class

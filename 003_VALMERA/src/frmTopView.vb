@@ -822,8 +822,32 @@ Public Class frmTopView
 
     End Sub
 
+    ''' <summary>
+    ''' Deletes the current layer. The last layer stays, and a layer that still holds groups is
+    ''' kept until they are deleted; afterwards the first layer becomes the current one.
+    ''' </summary>
     Private Sub btnDelLayer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelLayer.Click
+        Dim DelLayer As TWPSLayer = Common.ENGINE.AktLayer
+        If DelLayer Is Nothing Then Exit Sub
 
+        If Common.PROJECT.Layer.Count <= 1 Then
+            MsgBox("The last layer can't be deleted.", MsgBoxStyle.Information)
+            Exit Sub
+        End If
+
+        For Each Agg As TWPSAggregat In Common.PROJECT.Aggregats
+            If Agg.LayerGUID = DelLayer.GUID Then
+                MsgBox("This layer is not empty. Delete its Aggregats first.", MsgBoxStyle.Information)
+                Exit Sub
+            End If
+        Next
+
+        If MsgBox("Delete layer " & DelLayer.Name & "?", MsgBoxStyle.Question Or MsgBoxStyle.YesNo) <> MsgBoxResult.Yes Then Exit Sub
+
+        Common.PROJECT.Layer.Remove(DelLayer)
+        Common.ENGINE.AktLayer = Nothing
+        Me.ShowLayers()
+        Me.pDraw.Refresh()
     End Sub
 
     Private Sub cmbLayer_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmbLayer.SelectedIndexChanged
