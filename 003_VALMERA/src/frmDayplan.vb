@@ -621,8 +621,8 @@ Public Class frmDayplan
                     If (Start) >= T2S And (Start) <= (T2E) Then
                         Move = True
                         MoveTo = T2S + TDI2.Lenght + 1
-                        If MoveTo + TDI2.Lenght > 86400 Then
-                            MoveTo = 86400 - TDI2.Lenght
+                        If MoveTo + TDI1.Lenght > 86400 Then
+                            MoveTo = 86400 - TDI1.Lenght
                             ' Near the end of the day the item is left where it is instead of
                             ' being pushed.
                             Move = False
