@@ -39,6 +39,13 @@ Module Common
         If Not diP.Exists Then
             diP.Create()
         End If
+        ' The export uploads ftp.png last as its completion flag; a one-pixel picture is enough.
+        Dim ftpFlag As String = IO.Path.Combine(My.Settings.DataPath, "ftp.png")
+        If Not IO.File.Exists(ftpFlag) Then
+            Using bmp As New Bitmap(1, 1)
+                bmp.Save(ftpFlag, Imaging.ImageFormat.Png)
+            End Using
+        End If
 
         My.Settings.Save()
 
