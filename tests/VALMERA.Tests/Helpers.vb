@@ -71,3 +71,30 @@ Friend Module Typing
     End Sub
 
 End Module
+
+''' <summary>
+''' Answers the next folder dialog (Mono's CommonDialog form "DialogForm" of a FolderBrowserDialog)
+''' with a queued folder (OK), while anything is queued.
+''' </summary>
+Friend Module Folders
+
+    Friend ReadOnly Queue As New Queue(Of String)
+    Private WithEvents FolderTimer As Timer
+
+    Friend Sub Pick(ByVal Folder As String)
+        Queue.Enqueue(Folder)
+        If FolderTimer Is Nothing Then FolderTimer = New Timer With {.Interval = 50, .Enabled = True}
+    End Sub
+
+    Private Sub FolderTimer_Tick(sender As Object, e As EventArgs) Handles FolderTimer.Tick
+        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+            If Not f.Modal OrElse f.GetType.Name <> "DialogForm" OrElse Queue.Count = 0 Then Continue For
+            Dim dlg As Object = f.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+            If TypeOf dlg Is FolderBrowserDialog Then
+                DirectCast(dlg, FolderBrowserDialog).SelectedPath = Queue.Dequeue()
+                f.DialogResult = DialogResult.OK
+            End If
+        Next
+    End Sub
+
+End Module
