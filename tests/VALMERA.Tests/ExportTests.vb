@@ -121,7 +121,8 @@ Public Class ExportTests
                 Assert.Equal(File.ReadAllBytes(Path.Combine(Target.FullName, n)), File.ReadAllBytes(Path.Combine(Sd.FullName, n)))
             Next
             Dim Log As String = String.Join(vbLf, Wecs.GetLog())
-            Assert.True(Log.IndexOf("TIMEPLANER 0") < Log.IndexOf("ABORT") AndAlso Log.IndexOf("ABORT") < Log.IndexOf("TIMEPLANER 2"))
+            Dim Off As Integer = Log.IndexOf("TIMEPLANER 0"), Abort As Integer = Log.IndexOf("ABORT")
+            Assert.True(0 <= Off AndAlso Off < Abort AndAlso Abort < Log.IndexOf("TIMEPLANER 2"))
         Finally
             VALMERA.My.Settings.WECS_ControllerIP = OldIP
             frm.Close()
