@@ -3,8 +3,9 @@ Imports FennoZa.xmlio
 
 ''' <summary>
 ''' A sequence: blocks of effects on a time line plus one audio file. Saved in project.weps as
-''' element TEffect_Sequence with its blocks below "blocks". While it plays, a clock thread moves
-''' the song position, starts the blocks' effects at their times and keeps the audio in step.
+''' element TEffect_Sequence with its blocks below "blocks". While it plays, the engine's main
+''' thread clocks it: the song position moves, the blocks' effects start at their times and the
+''' audio is kept in step.
 ''' </summary>
 Public Class TEffect_Sequence
     Inherits TBaseEffect
@@ -133,10 +134,9 @@ Public Class TEffect_Sequence
     Private _SongPosition As Double = 0
 
     ' Clock of a playing sequence
-    Private _ClockThread As Threading.Thread = Nothing
-    Private _ClockEnd As Boolean = False
     Private _PlayStartSysTime As Double
     Private _PlayStartPosition As Double
+    Private _LastClockPosition As Double = 0
     Private ReadOnly _Lock As New Object
 
     Public ReadOnly Property State As EffectStates
@@ -273,13 +273,6 @@ Public Class TEffect_Sequence
         End SyncLock
 
         FollowAudio(_SongPosition)
-
-        _ClockEnd = False
-        Dim t As New Threading.Thread(AddressOf ClockLoop)
-        t.IsBackground = True
-        t.Name = "Sequence " & Name
-        _ClockThread = t
-        t.Start()
     End Sub
 
     ''' <summary>
@@ -291,7 +284,6 @@ Public Class TEffect_Sequence
             _SongPosition = _PlayStartPosition + (SysTime - _PlayStartSysTime)
             _State = EffectStates.IsPause
         End SyncLock
-        StopClock()
         If _Audio IsNot Nothing Then
             Try
                 _Audio.PauseSong()
@@ -312,7 +304,6 @@ Public Class TEffect_Sequence
             End If
             _State = EffectStates.IsStop
         End SyncLock
-        StopClock()
         If _Audio IsNot Nothing Then
             Try
                 _Audio.StopSong()
@@ -321,63 +312,44 @@ Public Class TEffect_Sequence
         End If
     End Sub
 
-    Private Sub StopClock()
-        _ClockEnd = True
-        Dim t As Threading.Thread = _ClockThread
-        If t IsNot Nothing AndAlso t IsNot Threading.Thread.CurrentThread Then
-            t.Join(500)
-        End If
-        _ClockThread = Nothing
-    End Sub
-
-    Private _LastClockPosition As Double = 0
-
     ''' <summary>
-    ''' Runs while the sequence plays: every 25 ms the position follows the engine's clock, the
-    ''' blocks passed are played, and at the end the sequence stops and asks for home.
+    ''' Called by the engine's main thread on every pass before the fade math: while the sequence
+    ''' plays, the position follows the engine's clock, the blocks passed are played, and at the
+    ''' end the sequence stops and asks for home.
     ''' </summary>
-    Private Sub ClockLoop()
-        Do
-            If _ClockEnd Then Exit Do
-            If Common.ENGINE Is Nothing Then Exit Do
+    Public Sub Clock(ByVal SysTime As Double)
+        Dim pos As Double
+        Dim fromPos As Double
+        Dim ended As Boolean = False
 
-            Dim tnow As Double = Common.ENGINE.SYSTIME
-            Dim pos As Double
-            Dim fromPos As Double
-            Dim ended As Boolean = False
-
-            SyncLock _Lock
-                If _State <> EffectStates.IsRun Then Exit Do
-                pos = _PlayStartPosition + (tnow - _PlayStartSysTime)
-                If pos >= SequenceLenght Then
-                    pos = SequenceLenght
-                    ended = True
-                End If
-                fromPos = _LastClockPosition
-                _LastClockPosition = pos
-                _SongPosition = pos
-            End SyncLock
-
-            ExecuteBlocks(fromPos, pos, tnow)
-            FollowAudio(pos)
-            RaiseSongpositionChanged(pos)
-
-            If ended Then
-                SyncLock _Lock
-                    _State = EffectStates.IsStop
-                End SyncLock
-                If _Audio IsNot Nothing Then
-                    Try
-                        _Audio.StopSong()
-                    Catch ex As Exception
-                    End Try
-                End If
-                RaiseHomeAll()
-                Exit Do
+        SyncLock _Lock
+            If _State <> EffectStates.IsRun Then Exit Sub
+            pos = _PlayStartPosition + (SysTime - _PlayStartSysTime)
+            If pos >= SequenceLenght Then
+                pos = SequenceLenght
+                ended = True
             End If
+            fromPos = _LastClockPosition
+            _LastClockPosition = pos
+            _SongPosition = pos
+        End SyncLock
 
-            Threading.Thread.Sleep(25)
-        Loop
+        ExecuteBlocks(fromPos, pos, SysTime)
+        FollowAudio(pos)
+        RaiseSongpositionChanged(pos)
+
+        If ended Then
+            SyncLock _Lock
+                _State = EffectStates.IsStop
+            End SyncLock
+            If _Audio IsNot Nothing Then
+                Try
+                    _Audio.StopSong()
+                Catch ex As Exception
+                End Try
+            End If
+            RaiseHomeAll()
+        End If
     End Sub
 
     ''' <summary>
@@ -448,7 +420,6 @@ Public Class TEffect_Sequence
         Next
         T._Audio = Nothing
         T._State = EffectStates.IsStop
-        T._ClockThread = Nothing
         Return T
     End Function
 

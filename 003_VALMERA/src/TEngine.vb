@@ -435,6 +435,9 @@ Public Class TEngine
 
 		Do
 			If (_ThreadPause = False) And (_FadeMath IsNot Nothing) Then
+				' A playing sequence starts its blocks' effects before the fade math computes them.
+				Dim seq As TEffect_Sequence = AktSequence
+				If seq IsNot Nothing Then seq.Clock(SYSTIME)
 				_FadeMath.Clock(SYSTIME, False)
 			End If
 
