@@ -981,7 +981,7 @@ Public Class frmSequencer
         Dim deltatime As Double = Me.PixelToTime(speed)
 
         ' Tag 1 spools forward and 2 spools back. Any other Tag, including Nothing, makes a tick
-        ' do nothing, so the timer can stay enabled without moving the song position.
+        ' do nothing.
         If Me.SpoolTimer.Tag = 1 Then
             Dim nt As Double = Common.ENGINE.AktSequence.SongPosition + deltatime
             If nt <= Common.ENGINE.AktSequence.SequenceLenght Then
@@ -1127,7 +1127,7 @@ Public Class frmSequencer
 
     Private Sub btnFWD_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnFWD.MouseUp
         Me.SpoolTimer.Tag = Nothing
-        SpoolTimer.Enabled = True
+        SpoolTimer.Enabled = False
     End Sub
 
     Private Sub btnPrev_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnPrev.MouseDown
@@ -1138,7 +1138,7 @@ Public Class frmSequencer
 
     Private Sub btnPrev_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles btnPrev.MouseUp
         Me.SpoolTimer.Tag = Nothing
-        SpoolTimer.Enabled = True
+        SpoolTimer.Enabled = False
     End Sub
 
 #End Region
