@@ -515,6 +515,7 @@ Public Class frmSequencer
             ' All selected blocks are edited together in the property grid.
             frm.PropertyGrid1.SelectedObjects = L.ToArray
             frm.ShowDialog(Common.MainForm)
+            frm.Dispose()
             Me.RefreshAll()
         End If
 
@@ -951,6 +952,7 @@ Public Class frmSequencer
     Private Sub btnSeqSettings_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSeqSettings.Click
         Dim frm As New frmSeqSettings
         frm.ShowDialog(Common.MainForm)
+        frm.Dispose()
         Me.ShowValues()
 
         Dim maxi As Integer = (Common.ENGINE.AktSequence.SequenceLenght - Me.TimeWidth + 1) * 25
