@@ -78,54 +78,42 @@ Public Class LiveScriptHelpTests
 
     <Fact>
     Public Sub P27_RunModePressSendsRunReleaseAbortAndScheduleEnableTimeplaner()
-        Program.Start()
-        ' Addresses of its own, so that no other controller stand-in on 127.0.0.2 answers instead.
-        Dim st As VALMERA.My.MySettings = VALMERA.My.Settings
-        Dim oldLocal As String = st.WECS_LocalIP, oldController As String = st.WECS_ControllerIP
-        st.WECS_LocalIP = "127.0.0.61" : st.WECS_ControllerIP = "127.0.0.62"
-        ENGINE.Network.Close() : ENGINE.Network.Begin()
-        Try
-            Using wecs As New WecsController.WecsControllerStandIn
-                wecs.Start("127.0.0.62")
-                NewLiveProject()
-                Dim seq As New TEffect_Sequence With {.Name = "Evening.xml"}
-                PROJECT.Effects.Add(seq)
-                Dim btn As TLivePanelButton = AddButton()
-                btn.EffectContentGUID = seq.GUID
-                SetEditMode(False)
+        Controller.Start()
+        Dim wecs As WecsController.WecsControllerStandIn = Controller.StandIn
+        NewLiveProject()
+        Dim seq As New TEffect_Sequence With {.Name = "Evening.xml"}
+        PROJECT.Effects.Add(seq)
+        Dim btn As TLivePanelButton = AddButton()
+        btn.EffectContentGUID = seq.GUID
+        SetEditMode(False)
 
-                Dim sw As Stopwatch = Stopwatch.StartNew
-                Do While ENGINE.Network.AllFoundWECS_Nodes.Count = 0 And sw.ElapsedMilliseconds < 5000
-                    Threading.Thread.Sleep(50)
-                Loop
-                btn.VisibleObject.Checked = True
-                sw.Restart()
-                Do While wecs.CurrentShow = "" And sw.ElapsedMilliseconds < 3000
-                    Threading.Thread.Sleep(50)
-                Loop
-                Assert.Equal("Evening.wds", wecs.CurrentShow)
-                Assert.True(btn.VisibleObject.Checked)
+        Dim sw As Stopwatch = Stopwatch.StartNew
+        Do While ENGINE.Network.AllFoundWECS_Nodes.Count = 0 And sw.ElapsedMilliseconds < 5000
+            Threading.Thread.Sleep(50)
+        Loop
+        btn.VisibleObject.Checked = True
+        sw.Restart()
+        Do While wecs.CurrentShow = "" And sw.ElapsedMilliseconds < 3000
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.Equal("Evening.wds", wecs.CurrentShow)
+        Assert.True(btn.VisibleObject.Checked)
 
-                btn.VisibleObject.Checked = False
-                sw.Restart()
-                Do While wecs.CurrentShow <> "" And sw.ElapsedMilliseconds < 3000
-                    Threading.Thread.Sleep(50)
-                Loop
-                Assert.Equal("", wecs.CurrentShow)
+        btn.VisibleObject.Checked = False
+        sw.Restart()
+        Do While wecs.CurrentShow <> "" And sw.ElapsedMilliseconds < 3000
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.Equal("", wecs.CurrentShow)
 
-                ' "Schedule enable": the check box's new state goes out on MouseUp
-                MainForm.chkTimeplanerEnabled.Checked = True
-                GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(MainForm.chkTimeplanerEnabled, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
-                sw.Restart()
-                Do While Not wecs.TimePlanerEnabled And sw.ElapsedMilliseconds < 3000
-                    Threading.Thread.Sleep(50)
-                Loop
-                Assert.True(wecs.TimePlanerEnabled)
-            End Using
-        Finally
-            st.WECS_LocalIP = oldLocal : st.WECS_ControllerIP = oldController
-            ENGINE.Network.Close() : ENGINE.Network.Begin()
-        End Try
+        ' "Schedule enable": the check box's new state goes out on MouseUp
+        MainForm.chkTimeplanerEnabled.Checked = True
+        GetType(Control).GetMethod("OnMouseUp", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(MainForm.chkTimeplanerEnabled, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        sw.Restart()
+        Do While Not wecs.TimePlanerEnabled And sw.ElapsedMilliseconds < 3000
+            Threading.Thread.Sleep(50)
+        Loop
+        Assert.True(wecs.TimePlanerEnabled)
     End Sub
 
     <Fact>
