@@ -6,7 +6,7 @@ Imports System.Reflection
 ''' </summary>
 Public Class ExportTests
 
-    Private Const CONTROLLER As String = "127.0.0.5"
+    Private Const CONTROLLER As String = VALMERA.Tests.Controller.ControllerIP
 
     ''' <summary>
     ''' A new project with one dimmer at DMX line 0, address 101, the scene "Full" (dimmer at full),
@@ -102,31 +102,29 @@ Public Class ExportTests
         ' Export over the network: FTP server and controller stand-in on one loopback address
         Dim Sd As DirectoryInfo = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Program.NewName("ftp"), "sdcard"))
         Dim Ftp As Process = Process.Start(New ProcessStartInfo("/usr/bin/python3", "-m pyftpdlib -i " & CONTROLLER & " -p 21 -w -d " & Sd.Parent.FullName) With {.UseShellExecute = False})
-        Dim Wecs As New WecsController.WecsControllerStandIn With {.TimePlanerEnabled = True}
-        Dim OldIP As String = VALMERA.My.Settings.WECS_ControllerIP
+        ' The program's own controller (the shared stand-in) with its FTP server on the same address.
+        VALMERA.Tests.Controller.Start()
+        Dim Wecs As WecsController.WecsControllerStandIn = VALMERA.Tests.Controller.StandIn
+        Wecs.TimePlanerEnabled = True
+        Dim Reloads As Integer = Wecs.TimePlanerReloadCount
         Try
-            Wecs.Start(CONTROLLER)
-            VALMERA.My.Settings.WECS_ControllerIP = CONTROLLER
-            WaitFor(Function() ENGINE.Network.AvaiableWECS_IP = CONTROLLER, 15)
             WaitFor(Function() ENGINE.Network.WECS_TIMEPLANER_ENABLED, 15)
 
             frm = New frmExport
             frm.Show()
             Click(frm, "btnSelAll_Click")
             Click(frm, "btnExportOverNetwork_Click")
-            WaitFor(Function() Wecs.TimePlanerReloadCount = 1 AndAlso Wecs.TimePlanerEnabled AndAlso frm.btnExportOverNetwork.Enabled, 60)
+            WaitFor(Function() Wecs.TimePlanerReloadCount = Reloads + 1 AndAlso Wecs.TimePlanerEnabled AndAlso frm.btnExportOverNetwork.Enabled, 60)
 
             Assert.Equal(Expected.Concat({"ftp.png"}).OrderBy(Function(x) x, StringComparer.Ordinal).ToArray, Names(Sd.FullName))
             For Each n As String In {"Intro.wds", "song.mp3", "wecs_script.txt"}
                 Assert.Equal(File.ReadAllBytes(Path.Combine(Target.FullName, n)), File.ReadAllBytes(Path.Combine(Sd.FullName, n)))
             Next
             Dim Log As String = String.Join(vbLf, Wecs.GetLog())
-            Dim Off As Integer = Log.IndexOf("TIMEPLANER 0"), Abort As Integer = Log.IndexOf("ABORT")
-            Assert.True(0 <= Off AndAlso Off < Abort AndAlso Abort < Log.IndexOf("TIMEPLANER 2"))
+            Dim Off As Integer = Log.LastIndexOf("TIMEPLANER 0"), Abort As Integer = Log.IndexOf("ABORT", Math.Max(Off, 0))
+            Assert.True(0 <= Off AndAlso Off < Abort AndAlso Abort < Log.IndexOf("TIMEPLANER 2", Abort))
         Finally
-            VALMERA.My.Settings.WECS_ControllerIP = OldIP
             frm.Close()
-            Wecs.Stop()
             Ftp.Kill()
             Ftp.WaitForExit()
         End Try

@@ -8,20 +8,43 @@ Friend Module Program
 
     Friend MainForm As frmMain
     Friend ReadOnly Answers As New Dictionary(Of String, DialogResult) From {{"frmOpenDialog", DialogResult.Cancel}, {"MessageBoxForm", DialogResult.No}}
-    Private WithEvents AnswerTimer As Timer
+    Private ReadOnly Responders As New List(Of Action(Of Form))
+    Private AnswerTimer As Threading.Timer
 
     Friend Sub Start()
-        If MainForm IsNot Nothing Then Exit Sub
-        Dim wp As String = Path.Combine(Path.GetTempPath(), "weps-tests-" & Guid.NewGuid.ToString("N"))
-        Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Tools.REGISTRY_KEY).SetValue(Tools.REGISTRY_VALUE_WORKPATH, wp)
-        AnswerTimer = New Timer With {.Interval = 50, .Enabled = True}
+        If MainForm IsNot Nothing AndAlso Not MainForm.InvokeRequired Then Exit Sub
+        If ENGINE IsNot Nothing Then
+            ' Closing or owning a form waits for the thread that made it, and the runner moves
+            ' tests between threads: the program is started anew on this test's thread, and the
+            ' one before lets go of its engine and its port.
+            ENGINE.Network.Close()
+            If ENGINE.CHANNELLIST IsNot Nothing Then ENGINE.Dispose()
+        Else
+            Dim wp As String = Path.Combine(Path.GetTempPath(), "weps-tests-" & Guid.NewGuid.ToString("N"))
+            Microsoft.Win32.Registry.CurrentUser.CreateSubKey(Tools.REGISTRY_KEY).SetValue(Tools.REGISTRY_VALUE_WORKPATH, wp)
+            Respond(Sub(f) If Answers.ContainsKey(f.GetType.Name) Then f.DialogResult = Answers(f.GetType.Name))
+        End If
         MainForm = New frmMain
     End Sub
 
-    Private Sub AnswerTimer_Tick(sender As Object, e As EventArgs) Handles AnswerTimer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-            If f.Modal AndAlso Answers.ContainsKey(f.GetType.Name) Then f.DialogResult = Answers(f.GetType.Name)
-        Next
+    ''' <summary>
+    ''' Every 50 ms each shown modal dialog is handed to the responders on its own thread (a
+    ''' WinForms timer ticks only on the thread that made it, and tests run on several).
+    ''' </summary>
+    Friend Sub Respond(ByVal Responder As Action(Of Form))
+        SyncLock Responders
+            If Responders.Contains(Responder) Then Exit Sub
+            Responders.Add(Responder)
+        End SyncLock
+        If AnswerTimer IsNot Nothing Then Exit Sub
+        AnswerTimer = New Threading.Timer(Sub()
+                                              Try
+                                                  For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
+                                                      If f.IsHandleCreated AndAlso f.Modal Then f.BeginInvoke(Sub() If f.Modal AndAlso f.Visible Then Responders.ToList.ForEach(Sub(r) If f.Modal Then r(f)))
+                                                  Next
+                                              Catch ex As InvalidOperationException
+                                              End Try
+                                          End Sub, Nothing, 50, 50)
     End Sub
 
     ''' <summary>
@@ -41,33 +64,29 @@ Friend Module Typing
 
     Friend ReadOnly Texts As New Queue(Of String)
     Friend ReadOnly Files As New Queue(Of String)
-    Private WithEvents TypeTimer As Timer
 
     Friend Sub Say(ByVal ParamArray Answers() As String)
         For Each a As String In Answers
             Texts.Enqueue(a)
         Next
-        If TypeTimer Is Nothing Then TypeTimer = New Timer With {.Interval = 50, .Enabled = True}
+        Program.Respond(AddressOf Answer)
     End Sub
 
     Friend Sub Pick(ByVal FileName As String)
         Files.Enqueue(FileName)
-        If TypeTimer Is Nothing Then TypeTimer = New Timer With {.Interval = 50, .Enabled = True}
+        Program.Respond(AddressOf Answer)
     End Sub
 
-    Private Sub TypeTimer_Tick(sender As Object, e As EventArgs) Handles TypeTimer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-            If Not f.Modal Then Continue For
-            If TypeOf f Is frmInputBox AndAlso Texts.Count > 0 Then
-                DirectCast(f, frmInputBox).Textbox1.Text = Texts.Dequeue()
-                f.DialogResult = DialogResult.OK
-            ElseIf f.GetType.Name = "DialogForm" AndAlso Files.Count > 0 Then
-                Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
-                Dim dlg As Object = f.GetType.GetField("owner", Flags).GetValue(f)
-                CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(dlg), ComboBox).Text = Files.Dequeue()
-                CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(dlg), Button).PerformClick()
-            End If
-        Next
+    Private Sub Answer(ByVal f As Form)
+        If TypeOf f Is frmInputBox AndAlso Texts.Count > 0 Then
+            DirectCast(f, frmInputBox).Textbox1.Text = Texts.Dequeue()
+            f.DialogResult = DialogResult.OK
+        ElseIf f.GetType.Name = "DialogForm" AndAlso Files.Count > 0 Then
+            Dim Flags As Reflection.BindingFlags = Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance
+            Dim dlg As Object = f.GetType.GetField("owner", Flags).GetValue(f)
+            CType(GetType(FileDialog).GetField("fileNameComboBox", Flags).GetValue(dlg), ComboBox).Text = Files.Dequeue()
+            CType(GetType(FileDialog).GetField("openSaveButton", Flags).GetValue(dlg), Button).PerformClick()
+        End If
     End Sub
 
 End Module
@@ -117,22 +136,19 @@ End Module
 Friend Module Folders
 
     Friend ReadOnly Queue As New Queue(Of String)
-    Private WithEvents FolderTimer As Timer
 
     Friend Sub Pick(ByVal Folder As String)
         Queue.Enqueue(Folder)
-        If FolderTimer Is Nothing Then FolderTimer = New Timer With {.Interval = 50, .Enabled = True}
+        Program.Respond(AddressOf Answer)
     End Sub
 
-    Private Sub FolderTimer_Tick(sender As Object, e As EventArgs) Handles FolderTimer.Tick
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
-            If Not f.Modal OrElse f.GetType.Name <> "DialogForm" OrElse Queue.Count = 0 Then Continue For
-            Dim dlg As Object = f.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
-            If TypeOf dlg Is FolderBrowserDialog Then
-                DirectCast(dlg, FolderBrowserDialog).SelectedPath = Queue.Dequeue()
-                f.DialogResult = DialogResult.OK
-            End If
-        Next
+    Private Sub Answer(ByVal f As Form)
+        If f.GetType.Name <> "DialogForm" OrElse Queue.Count = 0 Then Exit Sub
+        Dim dlg As Object = f.GetType.GetField("owner", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(f)
+        If TypeOf dlg Is FolderBrowserDialog Then
+            DirectCast(dlg, FolderBrowserDialog).SelectedPath = Queue.Dequeue()
+            f.DialogResult = DialogResult.OK
+        End If
     End Sub
 
 End Module

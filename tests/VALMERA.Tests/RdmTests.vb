@@ -231,7 +231,12 @@ Public Class RdmTests
             Assert.True(WaitFor(Function() net.AvaiableWECS_IP = "127.0.6.5", 2000))
 
             net.WecsRDM.SetIdentify("7f.f0.00.00.01.02", 258, 1)
-            Assert.Equal(New Byte() {&H7F, &HF0, 0, 0, 1, 2, 2, 1, 1}, peer.Receive(ep).Skip(20).ToArray)
+            ' The program's own engine polls the same address now: its polls carry no payload.
+            Dim got As Byte()
+            Do
+                got = peer.Receive(ep).Skip(20).ToArray
+            Loop While got.Length = 0
+            Assert.Equal(New Byte() {&H7F, &HF0, 0, 0, 1, 2, 2, 1, 1}, got)
         Finally
             VALMERA.My.Settings.WECS_LocalIP = LocalIP
             VALMERA.My.Settings.WECS_ControllerIP = ControllerIP
