@@ -139,7 +139,7 @@ Namespace Un4seen.Bass
             If String.IsNullOrEmpty(file) OrElse Not IO.File.Exists(file) Then Return 0
             Dim data As Stream
             Try
-                Dim fs As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.Read)
+                Dim fs As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
                 If offset > 0 OrElse length > 0 Then
                     If offset < 0 OrElse offset >= fs.Length Then fs.Dispose() : Return 0
                     Dim len As Long = If(length > 0, Math.Min(length, fs.Length - offset), fs.Length - offset)
