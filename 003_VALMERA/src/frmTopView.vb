@@ -149,6 +149,12 @@ Public Class frmTopView
         Me.pDraw.Refresh()
     End Sub
 
+    Private Sub frmTopView_Disposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        ' The drawing panel was moved out of this form and is not disposed with it: the redraw
+        ' timer stops here, or every closed project keeps redrawing its sketch.
+        MyTimer.Stop()
+    End Sub
+
     Private Sub pDraw_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles pDraw.MouseDown
 
         ' memX/memY follow the pointer during drags; CurX/CurY keep the press point for the click

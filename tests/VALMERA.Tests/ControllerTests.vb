@@ -2,6 +2,7 @@
 ''' The WECS controller jobs (P6, P32, P28, P29) through the program's classes with the controller
 ''' stand-in on loopback, then the packet layout rules of TDradatoNetworkConnection.
 ''' </summary>
+<Collection("Program")>
 Public Class ControllerTests
 
     <Fact>

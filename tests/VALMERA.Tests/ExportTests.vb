@@ -4,6 +4,7 @@ Imports System.Reflection
 ''' The show export (frmExport, job P26): to a local folder and by FTP to the controller stand-in
 ''' (Debian's pyftpdlib on the stand-in's loopback address), then the .wds layout rules.
 ''' </summary>
+<Collection("Program")>
 Public Class ExportTests
 
     Private Const CONTROLLER As String = VALMERA.Tests.Controller.ControllerIP

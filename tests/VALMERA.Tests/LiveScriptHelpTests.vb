@@ -4,6 +4,7 @@ Imports System.Reflection
 ''' Live panel (P27), script editor (P30) and Info (P31), driven through the main window's menus,
 ''' its edit-mode check box and the live panel's mouse events.
 ''' </summary>
+<Collection("Program")>
 Public Class LiveScriptHelpTests
 
     ''' <summary>

@@ -2,6 +2,7 @@
 ''' Patch wizard (P7), assembly files (P8), schematic sketch (P9), DMX patch grid (P11) and the
 ''' patch rules they rest on.
 ''' </summary>
+<Collection("Program")>
 Public Class PatchTests
 
     ''' <summary>

@@ -5,6 +5,7 @@ Imports System.Xml
 ''' P20-P22: the day, week and year planners (frmDayplan, frmWeekPlan, frmYearPlan) driven through
 ''' their own handlers: library items dropped on the grid, mouse and context menus.
 ''' </summary>
+<Collection("Program")>
 Public Class PlannerTests
 
     ''' <summary>

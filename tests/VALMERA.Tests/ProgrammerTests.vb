@@ -3,6 +3,7 @@ Imports System.Reflection
 ''' <summary>
 ''' P14: the programmer screen (frmProgrammer) driven through its own controls' events.
 ''' </summary>
+<Collection("Program")>
 Public Class ProgrammerTests
 
     Private Shared ReadOnly Types As TFunctionTypes() = {TFunctionTypes.Dimmer, TFunctionTypes.Pan, TFunctionTypes.Tilt, TFunctionTypes.Red, TFunctionTypes.Green, TFunctionTypes.Blue}

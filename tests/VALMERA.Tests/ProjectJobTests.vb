@@ -2,6 +2,7 @@
 ''' P3 save, P4 save as, P5 exit and P34 clean-up on open, driven as the user drives them (menus and
 ''' toolbar of frmMain, the project manager, the input box), then the rules they rest on.
 ''' </summary>
+<Collection("Program")>
 Public Class ProjectJobTests
 
     ''' <summary>
@@ -176,6 +177,27 @@ Public Class ProjectJobTests
         Assert.Equal({"kept"}, PROJECT.Effects.Select(Function(x) x.Name).ToArray)
         Assert.False(File.Exists(Path.Combine(dir, "orphan.mp3")))
         Assert.True(File.Exists(Path.Combine(dir, "kept.mp3")))
+    End Sub
+
+    <Fact>
+    Public Sub NextProjectStopsTheClosedProjectsSketchRedrawing()
+        Program.Start()
+        Assert.True(Common.Project_New(Program.NewName("tv1")))
+        Dim oldSketch As Control = Screens.GetArea(Screens.ScreenAreas.TopLeft).Controls.Find("pDraw", True).Single
+        Assert.True(Common.Project_New(Program.NewName("tv2")))
+        Dim Pump As Action(Of Integer) = Sub(ms)
+                                             Dim sw As Stopwatch = Stopwatch.StartNew
+                                             Do While sw.ElapsedMilliseconds < ms
+                                                 Application.DoEvents()
+                                                 Threading.Thread.Sleep(10)
+                                             Loop
+                                         End Sub
+        ' A paint still queued when the project closed may come first.
+        Pump(100)
+        Dim paints As Integer = 0
+        AddHandler oldSketch.Paint, Sub() paints += 1
+        Pump(300)
+        Assert.Equal(0, paints)
     End Sub
 
     <Fact>

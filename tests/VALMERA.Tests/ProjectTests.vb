@@ -1,3 +1,4 @@
+<Collection("Program")>
 Public Class ProjectTests
 
     <Fact>

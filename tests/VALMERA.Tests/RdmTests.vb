@@ -2,6 +2,7 @@
 ''' RDM through the controller (P24, P10, P12, P13, P33) with the stand-in's simulated devices
 ''' (7F.F0.00.00.00.01/.02 pumps at 1 and 5, .03 a light at 20 on line 0; .04 valves on line 1).
 ''' </summary>
+<Collection("Program")>
 Public Class RdmTests
 
     ''' <summary>

@@ -1,5 +1,6 @@
 Imports System.Reflection
 
+<Collection("Program")>
 Public Class SequencerTests
 
     ''' <summary>

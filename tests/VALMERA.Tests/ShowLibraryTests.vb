@@ -4,6 +4,7 @@ Imports System.Reflection
 ''' The show library screen (frmShowLibrary): jobs P15, P16, P18, P19, P23, P25 through the
 ''' screen's own handlers on a temporary project, then the rules they rest on.
 ''' </summary>
+<Collection("Program")>
 Public Class ShowLibraryTests
 
     Private Shared ReadOnly Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
