@@ -284,7 +284,7 @@ Public Class TNetwork
     Private Sub OnSensorValueReply(ByVal Data As List(Of Byte))
         If Data.Count < 17 Then Exit Sub
         If Common.PROJECT Is Nothing Then Exit Sub
-        Dim uid As String = BytesToUID(Data, 0)
+        Dim uid As String = Helper.BytesToUID(Data.ToArray).ToLower
         Dim subID As Integer = Data(6) + Data(7) * 256
 
         For Each dev As RDMDevice In Common.PROJECT.RDMDevices.ToArray
@@ -314,7 +314,7 @@ Public Class TNetwork
     ''' </summary>
     Private Sub OnDiscShortMessageReply(ByVal Data As List(Of Byte))
         If Data.Count < 9 Or Common.PROJECT Is Nothing Then Exit Sub
-        Dim uid As String = BytesToUID(Data, 0)
+        Dim uid As String = Helper.BytesToUID(Data.ToArray).ToLower
         Dim subID As Integer = Data(6) + Data(7) * 256
         For Each dev As RDMDevice In Common.PROJECT.RDMDevices.ToArray
             If dev.UniqueID.ToLower = uid And dev.SubDeviceID = subID Then
@@ -425,25 +425,6 @@ Public Class TNetwork
         Next
         Return sb.ToString
     End Function
-
-    Friend Shared Function BytesToUID(ByVal Data As List(Of Byte), ByVal StartIndex As Integer) As String
-        Dim parts As New List(Of String)
-        For i As Integer = StartIndex To StartIndex + 5
-            parts.Add(Data(i).ToString("x2"))
-        Next
-        Return String.Join(".", parts.ToArray)
-    End Function
-
-    ''' <summary>
-    ''' "ff.ff.ff.ff.ff.ff" to six bytes.
-    ''' </summary>
-    Friend Shared Function UIDToBytes(ByVal UID As String) As List(Of Byte)
-        Dim ret As New List(Of Byte)
-        For Each p As String In Split(UID, ".")
-            ret.Add(Convert.ToByte(Trim(p), 16))
-        Next
-        Return ret
-    End Function
 #End Region
 
 End Class
@@ -465,7 +446,7 @@ Public Class TWecsRDM
     Public Function SetIdentify(ByVal UID As String, ByVal SubDevice As Integer, ByVal IdentifyOn As Integer) As Boolean
         If _Net.Connection Is Nothing Then Return False
         Dim payload As New List(Of Byte)
-        payload.AddRange(TNetwork.UIDToBytes(UID))
+        payload.AddRange(Helper.UID_To_Bytes(UID))
         payload.Add(CByte(SubDevice And &HFF))
         payload.Add(CByte((SubDevice >> 8) And &HFF))
         payload.Add(If(IdentifyOn <> 0, CByte(1), CByte(0)))
