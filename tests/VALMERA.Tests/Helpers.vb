@@ -14,9 +14,9 @@ Friend Module Program
     Friend Sub Start()
         If MainForm IsNot Nothing AndAlso Not MainForm.InvokeRequired Then Exit Sub
         If ENGINE IsNot Nothing Then
-            ' Closing or owning a form waits for the thread that made it, and the runner moves
-            ' tests between threads: the program is started anew on this test's thread, and the
-            ' one before lets go of its engine and its port.
+            ' After an exit (P5), or when the program was made on another thread (closing or
+            ' owning a form waits for the thread that made it), it is started anew on this
+            ' test's thread, and the one before lets go of its engine and its port.
             ENGINE.Network.Close()
             If ENGINE.CHANNELLIST IsNot Nothing Then ENGINE.Dispose()
         Else
@@ -28,8 +28,8 @@ Friend Module Program
     End Sub
 
     ''' <summary>
-    ''' Every 50 ms each shown modal dialog is handed to the responders on its own thread (a
-    ''' WinForms timer ticks only on the thread that made it, and tests run on several).
+    ''' Every 50 ms each shown modal dialog is handed to the responders on the thread that made
+    ''' it, whatever that thread is doing.
     ''' </summary>
     Friend Sub Respond(ByVal Responder As Action(Of Form))
         SyncLock Responders

@@ -6,8 +6,8 @@
 Public Class ProjectJobTests
 
     ''' <summary>
-    ''' Runs Body while a timer on this thread answers modal dialogs: Handle may act on a shown
-    ''' dialog (True: done with it), any other dialog gets its answer from Program.Answers.
+    ''' Runs Body while a timer on this thread hands each shown modal dialog to Handle (True: done
+    ''' with it); the others get their answer from Program.Answers, as in every test.
     ''' </summary>
     Private Shared Sub WithDialogs(ByVal Handle As Func(Of Form, Boolean), ByVal Body As Action)
         Dim done As New HashSet(Of Form)
@@ -15,11 +15,7 @@ Public Class ProjectJobTests
         AddHandler t.Tick, Sub()
                                For Each f As Form In Application.OpenForms.Cast(Of Form).ToList
                                    If Not f.Modal OrElse Not f.Visible OrElse done.Contains(f) Then Continue For
-                                   If Handle IsNot Nothing AndAlso Handle(f) Then
-                                       done.Add(f)
-                                   ElseIf Program.Answers.ContainsKey(f.GetType.Name) Then
-                                       f.DialogResult = Program.Answers(f.GetType.Name)
-                                   End If
+                                   If Handle(f) Then done.Add(f)
                                Next
                            End Sub
         t.Start()
@@ -169,7 +165,7 @@ Public Class ProjectJobTests
 
         Program.Answers("MessageBoxForm") = DialogResult.Yes
         Try
-            WithDialogs(Nothing, Sub() Assert.True(Common.Project_Open(Name)))
+            Assert.True(Common.Project_Open(Name))
         Finally
             Program.Answers("MessageBoxForm") = DialogResult.No
         End Try
@@ -259,7 +255,7 @@ Public Class ProjectJobTests
 
         Program.Answers("MessageBoxForm") = DialogResult.Yes
         Try
-            WithDialogs(Nothing, Sub() Assert.True(Common.Project_Open(Name)))
+            Assert.True(Common.Project_Open(Name))
         Finally
             Program.Answers("MessageBoxForm") = DialogResult.No
         End Try
@@ -279,7 +275,7 @@ Public Class ProjectJobTests
         PROJECT.Effects.Add(New TEffect_Audio With {.Name = "orphan", .ParentGUID = "", .AudioFilename = orphan})
         Assert.True(Common.Project_Save())
 
-        WithDialogs(Nothing, Sub() Assert.True(Common.Project_Open(Name)))
+        Assert.True(Common.Project_Open(Name))
 
         Assert.Equal("orphan", PROJECT.Effects.Single.Name)
         Assert.True(File.Exists(orphan))
@@ -308,7 +304,7 @@ Public Class ProjectJobTests
         Dim dir As String = Path.Combine(VALMERA.My.Settings.ProjectPath, used)
         Directory.CreateDirectory(dir)
         File.WriteAllText(Path.Combine(dir, "notes.txt"), "x")
-        WithDialogs(Nothing, Sub() Assert.False(Common.Project_New(used)))
+        Assert.False(Common.Project_New(used))
         Assert.False(File.Exists(Path.Combine(dir, "project.weps")))
 
         Dim before As Integer = Directory.GetDirectories(VALMERA.My.Settings.ProjectPath).Length
@@ -316,7 +312,7 @@ Public Class ProjectJobTests
         dlg.Show()
         Try
             dlg.txtNewName.Text = "   "
-            WithDialogs(Nothing, Sub() dlg.btnNew.PerformClick())
+            dlg.btnNew.PerformClick()
             Assert.Equal(DialogResult.None, dlg.DialogResult)
             Assert.Equal(before, Directory.GetDirectories(VALMERA.My.Settings.ProjectPath).Length)
         Finally
@@ -330,7 +326,7 @@ Public Class ProjectJobTests
         Assert.True(Common.Project_New(Program.NewName("cancel")))
         Program.Answers("MessageBoxForm") = DialogResult.Cancel
         Try
-            WithDialogs(Nothing, Sub() Program.MainForm.ExitToolStripMenuItem.PerformClick())
+            Program.MainForm.ExitToolStripMenuItem.PerformClick()
         Finally
             Program.Answers("MessageBoxForm") = DialogResult.No
         End Try
