@@ -6,10 +6,30 @@ Namespace Un4seen.Bass
     Friend MustInherit Class SampleSource
         Implements IDisposable
 
-        Public MustOverride ReadOnly Property SampleRate As Integer
-        Public MustOverride ReadOnly Property Channels As Integer
+        Protected ReadOnly _rate As Integer
+        Protected ReadOnly _channels As Integer
+        Protected ReadOnly _frames As Long
+
+        Protected Sub New(rate As Integer, channels As Integer, frames As Long)
+            _rate = rate : _channels = channels : _frames = frames
+        End Sub
+
+        Public ReadOnly Property SampleRate As Integer
+            Get
+                Return _rate
+            End Get
+        End Property
+        Public ReadOnly Property Channels As Integer
+            Get
+                Return _channels
+            End Get
+        End Property
         ''' <summary>Length in sample frames (one frame holds one sample per channel).</summary>
-        Public MustOverride ReadOnly Property TotalFrames As Long
+        Public ReadOnly Property TotalFrames As Long
+            Get
+                Return _frames
+            End Get
+        End Property
         Public MustOverride Sub Seek(frame As Long)
         ''' <summary>Reads up to frames frames into buffer (interleaved); returns the frames read.</summary>
         Public MustOverride Function Read(buffer As Single(), frames As Integer) As Integer
@@ -35,12 +55,10 @@ Namespace Un4seen.Bass
 
         Private ReadOnly _file As NLayer.MpegFile
         Private ReadOnly _stream As Stream
-        Private ReadOnly _channels As Integer
-        Private ReadOnly _rate As Integer
-        Private ReadOnly _frames As Long
 
         Private Sub New(stream As Stream, file As NLayer.MpegFile, rate As Integer, channels As Integer, frames As Long)
-            _stream = stream : _file = file : _rate = rate : _channels = channels : _frames = frames
+            MyBase.New(rate, channels, frames)
+            _stream = stream : _file = file
         End Sub
 
         Public Shared Function TryOpen(stream As Stream) As Mp3Source
@@ -72,22 +90,6 @@ Namespace Un4seen.Bass
             End Try
         End Function
 
-        Public Overrides ReadOnly Property SampleRate As Integer
-            Get
-                Return _rate
-            End Get
-        End Property
-        Public Overrides ReadOnly Property Channels As Integer
-            Get
-                Return _channels
-            End Get
-        End Property
-        Public Overrides ReadOnly Property TotalFrames As Long
-            Get
-                Return _frames
-            End Get
-        End Property
-
         Public Overrides Sub Seek(frame As Long)
             If frame < 0 Then frame = 0
             If frame > _frames Then frame = _frames
@@ -116,17 +118,14 @@ Namespace Un4seen.Bass
         Inherits SampleSource
 
         Private ReadOnly _stream As Stream
-        Private ReadOnly _rate As Integer
-        Private ReadOnly _channels As Integer
         Private ReadOnly _bits As Integer
         Private ReadOnly _isFloat As Boolean
         Private ReadOnly _dataStart As Long
-        Private ReadOnly _frames As Long
         Private _frame As Long
 
         Private Sub New(stream As Stream, rate As Integer, channels As Integer, bits As Integer, isFloat As Boolean, dataStart As Long, frames As Long)
-            _stream = stream : _rate = rate : _channels = channels : _bits = bits : _isFloat = isFloat
-            _dataStart = dataStart : _frames = frames
+            MyBase.New(rate, channels, frames)
+            _stream = stream : _bits = bits : _isFloat = isFloat : _dataStart = dataStart
             _stream.Position = dataStart
         End Sub
 
@@ -166,22 +165,6 @@ Namespace Un4seen.Bass
             End Try
             Return Nothing
         End Function
-
-        Public Overrides ReadOnly Property SampleRate As Integer
-            Get
-                Return _rate
-            End Get
-        End Property
-        Public Overrides ReadOnly Property Channels As Integer
-            Get
-                Return _channels
-            End Get
-        End Property
-        Public Overrides ReadOnly Property TotalFrames As Long
-            Get
-                Return _frames
-            End Get
-        End Property
 
         Public Overrides Sub Seek(frame As Long)
             If frame < 0 Then frame = 0
