@@ -223,7 +223,7 @@ Public Class TNetwork
         Dim ip As String = AvaiableWECS_IP
         If ip = "" Then Exit Sub
         Try
-            Connection.SendMessage(MyLocalIP, ip, TDradatoNetworkConnection.PaketTypeDefines.SendDMX, New List(Of Byte)(Buffer))
+            Connection.SendMessage(MyLocalIP, ip, TDradatoNetworkConnection.PaketTypeDefines.SendDMX, Buffer)
         Catch ex As Exception
         End Try
     End Sub
