@@ -283,9 +283,9 @@ Public Class TEngine
 		Dim listOk As New List(Of FennoZa.TFixture)
 		For Each g In listTempFixtures
 			If g.FullFilename <> "" Then
-				' FullFilename must contain "library"; the text after its first occurrence is
-				' lowercased and appended to LibPath.
-				Dim filenameshort() As String = Split(g.FullFilename.ToLower, "library")
+				' FullFilename must contain "library" (in any case); the text after its first
+				' occurrence keeps its case and is appended to LibPath.
+				Dim filenameshort() As String = Split(g.FullFilename, "library", -1, CompareMethod.Text)
 				Dim path As String = My.Settings.LibPath & filenameshort(1)
 				Dim newf As FennoZa.TFixture = FennoZa.FileIO.ImportFixture(New IO.FileInfo(path), 0)
 				If newf IsNot Nothing Then listOk.Add(newf)

@@ -32,7 +32,7 @@ Public Class PatchTests
     ''' A new project with Count assemblies of one library group (its first fixture dropped on the
     ''' assembly list) patched by the wizard from channel 1.
     ''' </summary>
-    Private Shared Sub NewProjectWithAssemblies(ByVal Group As String, ByVal Count As Integer)
+    Friend Shared Sub NewProjectWithAssemblies(ByVal Group As String, ByVal Count As Integer)
         Program.Start()
         Assert.True(Common.Project_New(Program.NewName("p7")))
         Dim PW As New frmPatchWizzard

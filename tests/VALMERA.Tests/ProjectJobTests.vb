@@ -9,7 +9,7 @@ Public Class ProjectJobTests
     ''' Runs Body while a timer on this thread hands each shown modal dialog to Handle (True: done
     ''' with it); the others get their answer from Program.Answers, as in every test.
     ''' </summary>
-    Private Shared Sub WithDialogs(ByVal Handle As Func(Of Form, Boolean), ByVal Body As Action)
+    Friend Shared Sub WithDialogs(ByVal Handle As Func(Of Form, Boolean), ByVal Body As Action)
         Dim done As New HashSet(Of Form)
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()

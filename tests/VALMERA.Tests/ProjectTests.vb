@@ -1,17 +1,34 @@
 <Collection("Program")>
 Public Class ProjectTests
 
+    ''' <summary>
+    ''' A project patched from the shipped library (mixed-case folders and files) opens again with
+    ''' no message box: each fixture file is found and imported again.
+    ''' </summary>
     <Fact>
     Public Sub P2_NewProjectIsWrittenAndOpensAgain()
-        Program.Start()
-        Dim Name As String = Program.NewName("p2")
-        Assert.True(Common.Project_New(Name))
+        PatchTests.NewProjectWithAssemblies("Pumps", 1)
+        Dim Name As String = Common.AktProjectPath.Name
         Dim weps As String = Path.Combine(VALMERA.My.Settings.ProjectPath, Name, "project.weps")
+        Assert.True(Common.Project_Save())
         Assert.True(File.Exists(weps))
 
-        Assert.True(Common.Project_Open(Name))
-        Assert.NotNull(PROJECT)
+        Dim boxes As New List(Of String)
+        Program.Answers.Remove("MessageBoxForm")
+        Try
+            ProjectJobTests.WithDialogs(Function(f As Form)
+                                            If f.GetType.Name <> "MessageBoxForm" Then Return False
+                                            boxes.Add(f.Text)
+                                            f.DialogResult = DialogResult.OK
+                                            Return True
+                                        End Function, Sub() Assert.True(Common.Project_Open(Name)))
+        Finally
+            Program.Answers("MessageBoxForm") = DialogResult.No
+        End Try
+
+        Assert.Empty(boxes)
         Assert.Equal(Path.Combine(VALMERA.My.Settings.ProjectPath, Name), Common.AktProjectPath.FullName)
+        Assert.Equal("Pump", ENGINE.CHANNELLIST.ListPatchedFixtures.Single.Name)
     End Sub
 
 End Class
