@@ -391,6 +391,8 @@ Partial Public Class TTimePlaner
         End If
 
 
+        ' Each item is handed on once in its window; the later ticks of that window give Nothing.
+        If ActiveDayPlanEvent Is xEvent Then Return Nothing
         xEvent = ActiveDayPlanEvent
         Return ActiveDayPlanEvent
         '==========================================================================

@@ -199,6 +199,26 @@ Public Class EngineTests
         d.Delete(True)
     End Sub
 
+    ' Rule: a Counts-1 item starts its sequence once in its three-second window; the next item
+    ' takes over from it and asks to break the running sequence.
+    <Fact>
+    Public Sub TimePlaner_StartsEachCountsOneItemOnce()
+        Dim day As New TDayplan With {.Name = "D"}
+        For Each item In {("Evening", 1), ("Finale", 4)}
+            day.Items.Add(New TDayPlanItem With {.StartBy = Now.AddSeconds(item.Item2).ToString("HH:mm:ss", Globalization.CultureInfo.InvariantCulture), .EventName = item.Item1, .EventType = TDayplanEventTypes.etSequence})
+        Next
+        Dim tp = Planner(day)
+        Dim started As New List(Of String)
+        AddHandler tp.StartSequence, Sub(s As Object, name As String, brk As Boolean, ByRef cancel As Boolean) started.Add(name & " " & brk)
+        tp.StartTimePlan()
+        Dim sw = Stopwatch.StartNew()
+        Do While sw.ElapsedMilliseconds < 8000
+            tp.Clock(0)
+            Threading.Thread.Sleep(20)
+        Loop
+        Assert.Equal({"Evening False", "Finale True"}, started)
+    End Sub
+
     ' F34: virtual masters and bridged IDs are stored and loaded; a bridged master is held at full in Transforming.
     <Fact>
     Public Sub F34_VirtualMasters_StoreLoadAndBridge()
