@@ -92,15 +92,15 @@ Public Class VMeter
         If Math.Abs(_Max - _Min) = 0 Then Exit Sub
         ' In VB "/" divides as floating point, so nothing is truncated. For example, a height of
         ' 216 with range -1..255 and Value 127 gives 216/256*128 = 108.
-        Dim w As Single = (e.ClipRectangle.Height / (_Max - _Min)) * (_Value - _Min)
+        Dim w As Single = (Me.Height / (_Max - _Min)) * (_Value - _Min)
 
         ' Alpha 100 lets the gradient show through the bar.
         Dim s As New SolidBrush(Color.FromArgb(100, _BarColor))
 
         ' The bar is anchored at the bottom and grows upward.
-        Dim tp As Single = e.ClipRectangle.Height - w
+        Dim tp As Single = Me.Height - w
 
-        e.Graphics.FillRectangle(s, 0, tp, e.ClipRectangle.Width, w)
+        e.Graphics.FillRectangle(s, 0, tp, Me.Width, w)
 
     End Sub
 End Class

@@ -60,8 +60,9 @@ Public Class xDrehCoder
 
     Public Property RastIndex() As Integer
         Get
-            ' With 9 ticks and Value 50 this gives Int(4.5) = 4.
-            Return Int(TickCount / 100 * Value)
+            ' With 9 ticks and Value 50 this gives Int(4.5) = 4. Rounded to three places first, so
+            ' a set index (Value 100 / 9, 0.99999 ticks) reads back as 1, not 0.
+            Return Int(Math.Round(TickCount / 100 * Value, 3))
         End Get
         Set(ByVal value As Integer)
             If value < 0 Then value = 0

@@ -51,7 +51,7 @@ Public Class xFaderVertical
             _Min = value
             ' Going through Value keeps _Value inside the new range.
             If _Value < _Min Then
-                Value = _Min
+                Me.Value = _Min
             End If
             Me.Refresh()
         End Set
@@ -64,7 +64,7 @@ Public Class xFaderVertical
             If _Max = value Then Exit Property
             _Max = value
             If _Value > _Max Then
-                Value = _Max
+                Me.Value = _Max
             End If
             Me.Refresh()
         End Set

@@ -162,6 +162,41 @@ Public Class ControlTests
         f.Close()
     End Sub
 
+    ' Rule (R1): a new Max or Min below or above Value pulls Value into the range.
+    <Fact>
+    Public Sub Fader_MinAndMaxClampValue()
+        Dim f As New xFaderVertical With {.Value = 100}
+        f.Max = 50
+        Assert.Equal(50, f.Value)
+        f.Max = 255
+        f.Min = 60
+        Assert.Equal(60, f.Value)
+    End Sub
+
+    ' Rule (R3): a set tick index reads back as that index.
+    <Fact>
+    Public Sub DrehCoder_RastIndexReadsBackTheSetIndex()
+        Dim d As New xDrehCoder With {.TickCount = 9}
+        For Each k In {1, 2, 3, 4, 6, 8}
+            d.RastIndex = k
+            Assert.Equal(k, d.RastIndex)
+        Next
+    End Sub
+
+    ' Rule (R6): a repaint of the top strip draws no bar there; the bar stands at the bottom.
+    <Fact>
+    Public Sub VMeter_PartialRepaintDrawsNoSecondBar()
+        Dim m As New VMeter With {.Size = New Size(26, 200), .Min = 0, .Max = 100, .Value = 30}
+        Dim b As New Bitmap(26, 200)
+        Using g = Graphics.FromImage(b)
+            Dim strip As New Rectangle(0, 0, 26, 60)
+            g.SetClip(strip)
+            RaiseProtected(m, "OnPaint", New PaintEventArgs(g, strip))
+        End Using
+        Assert.True(b.GetPixel(1, 50).R < 10)
+        Assert.True(Shot(m).GetPixel(1, 170).R > 40)
+    End Sub
+
     ' Every control paints into a bitmap without throwing, images included.
     <Fact>
     Public Sub AllControlsPaint()
