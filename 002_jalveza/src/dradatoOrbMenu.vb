@@ -104,8 +104,8 @@ Public Class dradatoOrbMenu
                 End If
             End If
         End If
-        ' Only the area from y 80 down is repainted on hover.
-        Me.Invalidate(New Rectangle(0, 80, Me.Width, Me.Height - 80))
+        ' Only the rows, from the head area down, are repainted on hover.
+        Me.Invalidate(New Rectangle(0, Int(Headh), Me.Width, Me.Height - Int(Headh)))
     End Sub
 #End Region
 
@@ -134,7 +134,10 @@ Public Class dradatoOrbMenu
         Dim sizf As SizeF = e.Graphics.MeasureString("X", Font2)
         ' The height follows the entries. For example, 4 entries, text height 15, header 50 and
         ' spacing 5 give 15*4 + 50 + 20 = 130.
+        Dim OldHeight As Integer = Me.Height
         Me.Height = (sizf.Height * Me.lstEntrys.Count) + Headh + (Me.lstEntrys.Count * AbstandY)  '# Das Control ReSizen
+        ' Under Mono a paint during which the control resizes is thrown away, so it is painted again.
+        If Me.Height <> OldHeight Then Me.Invalidate()
         Dim i As Single = Headh
         FillBackground(e.Graphics)
 

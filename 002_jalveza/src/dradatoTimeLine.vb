@@ -143,6 +143,7 @@ Public Class dradatoTimeline
     ''' </summary>
     Private Sub dradatoTimeline_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Me.MouseDown
         curMemX = e.X
+        LastDeltaTime = 0
 
         Dim s As Single = Height * 0.55
 
@@ -172,8 +173,8 @@ Public Class dradatoTimeline
         End If
 
         ' Handles the press as a first move, so a click in the upper area moves the playhead at
-        ' once. A click in the lower area resets LastDeltaTime to 0, so a click without a drag
-        ' leaves no momentum.
+        ' once. LastDeltaTime was reset above, so a click without a drag or a cue drag leaves no
+        ' momentum.
         dradatoTimeline_MouseMove(sender, e)
     End Sub
 

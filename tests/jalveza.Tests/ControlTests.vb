@@ -106,6 +106,41 @@ Public Class ControlTests
         Assert.Equal({"save"}, keys)
     End Sub
 
+    ''' <summary>The menu on a shown form as the example puts it: 200 px high until its first paint sizes it.</summary>
+    Private Shared Function ShownOrb(f As Form) As TOrb
+        Dim m As New TOrb With {.Bounds = New Rectangle(10, 10, 220, 200)}
+        m.Items.Add(New dradatoOrbMenuEntry("Open", Nothing, "open", dradatoOrbMenuEntry.dradatoOrbMenuEntryTypes.Text))
+        m.Items.Add(New dradatoOrbMenuEntry("Save", Nothing, "save", dradatoOrbMenuEntry.dradatoOrbMenuEntryTypes.Text))
+        m.Unlock()
+        f.Controls.Add(m)
+        f.Show()
+        Pump(300)
+        Return m
+    End Function
+
+    ' Rule (J7): the paint that sizes the menu is thrown away under Mono, so the menu paints again
+    ' at the height it gives itself.
+    <Fact>
+    Public Sub OrbMenu_PaintsAgainAtTheHeightItGivesItself()
+        Using f As New Form
+            Dim m = ShownOrb(f)
+            Assert.NotEqual(200, m.Height)
+            Assert.Contains(m.Height, m.PaintedHeights)
+        End Using
+    End Sub
+
+    ' Rule (J7): a hover repaints every row, the first one just under the 50 px head area too.
+    <Fact>
+    Public Sub OrbMenu_HoverRepaintsTheFirstRow()
+        Using f As New Form
+            Dim m = ShownOrb(f)
+            Dim rects As New List(Of Rectangle)
+            AddHandler m.Invalidated, Sub(s, e) rects.Add(e.InvalidRect)
+            Mouse(m, "Move", 20, 55)
+            Assert.InRange(rects.Single().Top, 0, 50)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub J8_ShadowBorder_ShadesFromInsideColourToOutsideColour()
         Dim s As New dradatoShadowBorder With {.Size = New Size(200, 100), .ColorInside = Color.Black, .ColorOutside = Color.White}
@@ -142,6 +177,25 @@ Public Class ControlTests
         Mouse(t, "Move", 700, y)
         Assert.Equal(6.0, t.TimeLeft, 3)
         Assert.Equal(6.0, t.CueMarker(0).OnTime, 3)
+    End Sub
+
+    ' Rule (J9): a cue drag after a scroll keeps the view where it is; the scroll's momentum is not
+    ' applied again.
+    <Fact>
+    Public Sub TimeLine_CueDragAfterAScrollDoesNotScroll()
+        Dim t As New dradatoTimeline With {.Size = New Size(1000, 343), .TimeLeft = 5}
+        t.CueMarker.Add(New dradatoTimeline.dradatoTimeLineMarker(14, "Cue", "g1", True))
+        Dim y = CInt(343 * 0.65) + 5
+        Mouse(t, "Down", 300, y)        ' 8 s: no cue there
+        Mouse(t, "Move", 200, y)
+        Mouse(t, "Up", 200, y)
+        t.TimeLeft = 11                 ' where the momentum ends
+        Mouse(t, "Down", 300, y)        ' 14 s: the cue
+        Mouse(t, "Move", 400, y)
+        Mouse(t, "Up", 400, y)
+        Pump(500)
+        Assert.Equal(15.0, t.CueMarker(0).OnTime, 3)
+        Assert.Equal(11.0, t.TimeLeft, 3)
     End Sub
 
     <Fact>
@@ -209,4 +263,13 @@ Public Class ControlTests
         Next
     End Sub
 
+End Class
+
+' Records the height the menu has when each paint begins.
+Friend Class TOrb : Inherits dradatoOrbMenu
+    Friend ReadOnly PaintedHeights As New List(Of Integer)
+    Protected Overrides Sub OnPaint(e As PaintEventArgs)
+        PaintedHeights.Add(Height)
+        MyBase.OnPaint(e)
+    End Sub
 End Class
