@@ -154,7 +154,9 @@ Namespace Un4seen.Bass
                     fs.Dispose()
                     data = New MemoryStream(part, 0, got, False)
                 Else
-                    data = fs
+                    ' Read whole, so the channel keeps no handle on the file.
+                    fs.Dispose()
+                    data = New MemoryStream(IO.File.ReadAllBytes(file), False)
                 End If
             Catch ex As Exception
                 Return 0
