@@ -7,6 +7,8 @@ Public Class ProjectTests
     ''' </summary>
     <Fact>
     Public Sub P2_NewProjectIsWrittenAndOpensAgain()
+        ' The program runs under de-DE (frmMain), so the library's fixture files are read that way.
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.GetCultureInfo("de-DE")
         PatchTests.NewProjectWithAssemblies("Pumps", 1)
         Dim Name As String = Common.AktProjectPath.Name
         Dim weps As String = Path.Combine(VALMERA.My.Settings.ProjectPath, Name, "project.weps")
