@@ -140,24 +140,20 @@ Namespace Un4seen.Bass
             Dim data As Stream
             Try
                 Dim fs As New FileStream(file, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
-                If offset > 0 OrElse length > 0 Then
-                    If offset < 0 OrElse offset >= fs.Length Then fs.Dispose() : Return 0
-                    Dim len As Long = If(length > 0, Math.Min(length, fs.Length - offset), fs.Length - offset)
-                    Dim part(CInt(len) - 1) As Byte
-                    fs.Position = offset
-                    Dim got As Integer = 0
-                    While got < part.Length
-                        Dim n As Integer = fs.Read(part, got, part.Length - got)
-                        If n <= 0 Then Exit While
-                        got += n
-                    End While
-                    fs.Dispose()
-                    data = New MemoryStream(part, 0, got, False)
-                Else
-                    ' Read whole, so the channel keeps no handle on the file.
-                    fs.Dispose()
-                    data = New MemoryStream(IO.File.ReadAllBytes(file), False)
-                End If
+                If (offset > 0 OrElse length > 0) AndAlso (offset < 0 OrElse offset >= fs.Length) Then fs.Dispose() : Return 0
+                ' The part asked for (offset and length 0: the whole file) is read into memory, so
+                ' the channel keeps no handle on the file.
+                Dim len As Long = If(length > 0, Math.Min(length, fs.Length - offset), fs.Length - offset)
+                Dim part(CInt(len) - 1) As Byte
+                fs.Position = offset
+                Dim got As Integer = 0
+                While got < part.Length
+                    Dim n As Integer = fs.Read(part, got, part.Length - got)
+                    If n <= 0 Then Exit While
+                    got += n
+                End While
+                fs.Dispose()
+                data = New MemoryStream(part, 0, got, False)
             Catch ex As Exception
                 Return 0
             End Try
