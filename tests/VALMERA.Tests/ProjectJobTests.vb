@@ -9,7 +9,7 @@ Public Class ProjectJobTests
     ''' Runs Body while a timer on this thread hands each shown modal dialog to Handle (True: done
     ''' with it); the others get their answer from Program.Answers, as in every test.
     ''' </summary>
-    Friend Shared Sub WithDialogs(ByVal Handle As Func(Of Form, Boolean), ByVal Body As Action)
+    Private Shared Sub WithDialogs(ByVal Handle As Func(Of Form, Boolean), ByVal Body As Action)
         Dim done As New HashSet(Of Form)
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
@@ -25,6 +25,25 @@ Public Class ProjectJobTests
             t.Dispose()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' Runs Body with every message box answered Answer here alone, and returns how many were shown.
+    ''' </summary>
+    Friend Shared Function CountMessageBoxes(ByVal Answer As DialogResult, ByVal Body As Action) As Integer
+        Dim boxes As Integer = 0
+        Program.Answers.Remove("MessageBoxForm")
+        Try
+            WithDialogs(Function(f As Form)
+                            If f.GetType.Name <> "MessageBoxForm" Then Return False
+                            boxes += 1
+                            f.DialogResult = Answer
+                            Return True
+                        End Function, Body)
+        Finally
+            Program.Answers("MessageBoxForm") = DialogResult.No
+        End Try
+        Return boxes
+    End Function
 
     ''' <summary>
     ''' Types Text into the input box (frmInputBox) and confirms it.
@@ -121,22 +140,9 @@ Public Class ProjectJobTests
             ENGINE.Network.EXT_SendWECSData(New List(Of Byte) From {5, 0, 200})
             WaitFor(Function() c.GetDmxValue(5) = 200)
             Dim eng As TEngine = ENGINE
-            Dim asked As Integer = 0
 
-            ' "Save all changed Projectdata?" answered No here alone.
-            Program.Answers.Remove("MessageBoxForm")
-            Try
-                WithDialogs(Function(f As Form)
-                                If f.GetType.Name <> "MessageBoxForm" Then Return False
-                                asked += 1
-                                f.DialogResult = DialogResult.No
-                                Return True
-                            End Function, Sub() Program.MainForm.ExitToolStripMenuItem.PerformClick())
-            Finally
-                Program.Answers("MessageBoxForm") = DialogResult.No
-            End Try
-
-            Assert.Equal(1, asked)
+            ' "Save all changed Projectdata?" answered No.
+            Assert.Equal(1, CountMessageBoxes(DialogResult.No, Sub() Program.MainForm.ExitToolStripMenuItem.PerformClick()))
             Assert.True(Program.MainForm.IsDisposed)
             WaitFor(Function() c.GetDmxValue(5) = 0)
             Assert.Null(eng.CHANNELLIST)
@@ -341,24 +347,12 @@ Public Class ProjectJobTests
         Directory.CreateDirectory(tmp)
         File.WriteAllText(Path.Combine(tmp, "fixture.tmp"), "x")
         Dim libDir As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Program.NewName("lib"))).FullName
-        Dim boxes As Integer = 0
-        Program.Answers.Remove("MessageBoxForm")
-        Try
-            ' The second run finds no temp folder, as on a fresh machine.
-            WithDialogs(Function(f As Form)
-                            If f.GetType.Name <> "MessageBoxForm" Then Return False
-                            boxes += 1
-                            f.DialogResult = DialogResult.OK
-                            Return True
-                        End Function, Sub()
-                                          FixtureLibrary.Init(libDir)
-                                          Assert.False(Directory.Exists(tmp))
-                                          FixtureLibrary.Init(libDir)
-                                      End Sub)
-        Finally
-            Program.Answers("MessageBoxForm") = DialogResult.No
-        End Try
-        Assert.Equal(0, boxes)
+        ' The second run finds no temp folder, as on a fresh machine.
+        Assert.Equal(0, CountMessageBoxes(DialogResult.OK, Sub()
+                                                              FixtureLibrary.Init(libDir)
+                                                              Assert.False(Directory.Exists(tmp))
+                                                              FixtureLibrary.Init(libDir)
+                                                          End Sub))
     End Sub
 
 End Class

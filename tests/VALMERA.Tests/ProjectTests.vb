@@ -15,20 +15,7 @@ Public Class ProjectTests
         Assert.True(Common.Project_Save())
         Assert.True(File.Exists(weps))
 
-        Dim boxes As New List(Of String)
-        Program.Answers.Remove("MessageBoxForm")
-        Try
-            ProjectJobTests.WithDialogs(Function(f As Form)
-                                            If f.GetType.Name <> "MessageBoxForm" Then Return False
-                                            boxes.Add(f.Text)
-                                            f.DialogResult = DialogResult.OK
-                                            Return True
-                                        End Function, Sub() Assert.True(Common.Project_Open(Name)))
-        Finally
-            Program.Answers("MessageBoxForm") = DialogResult.No
-        End Try
-
-        Assert.Empty(boxes)
+        Assert.Equal(0, ProjectJobTests.CountMessageBoxes(DialogResult.OK, Sub() Assert.True(Common.Project_Open(Name))))
         Assert.Equal(Path.Combine(VALMERA.My.Settings.ProjectPath, Name), Common.AktProjectPath.FullName)
         Assert.Equal("Pump", ENGINE.CHANNELLIST.ListPatchedFixtures.Single.Name)
     End Sub

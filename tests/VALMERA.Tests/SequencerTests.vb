@@ -30,7 +30,7 @@ Public Class SequencerTests
         Return New TEffect_Sequence.TBlock With {.Effect = Scene, .EffectGUID = Scene.GUID, .Caption = Scene.Name, .StartTime = StartTime, .FadeTime = 0, .FadeOut = FadeOut}
     End Function
 
-    Private Function ToneFile() As String
+    Friend Shared Function ToneFile() As String
         Dim src As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "FennoZa.Tests", "data", "tone2s.mp3"))
         Dim dst As String = Path.Combine(Common.AktProjectPath.FullName, "tone2s.mp3")
         File.Copy(src, dst, True)

@@ -175,21 +175,20 @@ Public Class ShowLibraryTests
     <Fact>
     Public Sub WdsImportOverALoadedAudioFileLeavesItWhole()
         NewProject()
-        Dim Tone As String = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "..", "..", "..", "..", "FennoZa.Tests", "data", "tone2s.mp3"))
-        Dim Loaded As String = Path.Combine(Common.AktProjectPath.FullName, "tone2s.mp3")
-        File.Copy(Tone, Loaded)
+        Dim Loaded As String = SequencerTests.ToneFile()
+        Dim LoadedLength As Long = New FileInfo(Loaded).Length
         Dim Seq As New TEffect_Sequence With {.Name = "show", .AudioFilename = Loaded}
         Seq.InitAudio(Common.AktProjectPath)
         Assert.NotNull(Seq.GetAudioObject)
         Dim Dir As DirectoryInfo = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), Program.NewName("wds")))
-        File.Copy(Tone, Path.Combine(Dir.FullName, "tone2s.mp3"))
+        File.Copy(Loaded, Path.Combine(Dir.FullName, "tone2s.mp3"))
         Dim Wds As String = Path.Combine(Dir.FullName, "show.wds")
         File.WriteAllBytes(Wds, New TExportShowStream(ENGINE).CreateHeader("Show", 20, True, 0, "tone2s.mp3", 100).ToArray)
 
         Typing.Pick(Wds)
         Click("ImportWdsFileToolStripMenuItem_Click")
 
-        Assert.Equal(New FileInfo(Tone).Length, New FileInfo(Loaded).Length)
+        Assert.Equal(LoadedLength, New FileInfo(Loaded).Length)
     End Sub
 
     <Fact>
