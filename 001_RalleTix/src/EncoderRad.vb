@@ -41,6 +41,10 @@ Public Class EncoderRad
         Dim bCoder As New Drawing2D.LinearGradientBrush(New PointF(aussenW + innerSizeW, aussenH), New PointF(aussenW, aussenH + innerSizeH), Me.CoderTouchPointColor, Color.FromArgb(100, 100, 100))
 
         e.Graphics.FillEllipse(bCoder, aussenW, aussenH, innerSizeW, innerSizeH)
+        bCoder.Dispose()
+        aCoder.Dispose()
+        oCoder.Dispose()
+        mCoder.Dispose()
 
     End Sub
     Private Function ComputeAngle(P As System.Drawing.PointF) As Single
