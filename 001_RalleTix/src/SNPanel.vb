@@ -13,11 +13,15 @@ Public Class SNPanel : Inherits System.Windows.Forms.Panel
         Dim orginalHeight As Single = Me.Height - halfHeight
         ' Each brush runs one pixel past its band so that the tiled wrap cannot show the far end
         ' colour at the seam.
-        Dim gbrush As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, 0 + halfHeight + 1), ColorFrom, ColorTo)
-        Dim gbrushMirror As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, halfHeight - 1), New Point(0, Me.Height), ColorMirrorFrom, ColorMirrorTo)
-        e.Graphics.FillRectangle(gbrush, 0, 0, Me.Width, halfHeight)
-        e.Graphics.FillRectangle(gbrushMirror, 0, halfHeight, Me.Width, orginalHeight)
-        e.Graphics.DrawRectangle(New System.Drawing.Pen(ColorMirrorTo), 0, 0, Me.Width, Me.Height)
+        Using gbrush As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, 0 + halfHeight + 1), ColorFrom, ColorTo)
+            Using gbrushMirror As System.Drawing.Drawing2D.LinearGradientBrush = New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, halfHeight - 1), New Point(0, Me.Height), ColorMirrorFrom, ColorMirrorTo)
+                Using borderPen As New System.Drawing.Pen(ColorMirrorTo)
+                    e.Graphics.FillRectangle(gbrush, 0, 0, Me.Width, halfHeight)
+                    e.Graphics.FillRectangle(gbrushMirror, 0, halfHeight, Me.Width, orginalHeight)
+                    e.Graphics.DrawRectangle(borderPen, 0, 0, Me.Width, Me.Height)
+                End Using
+            End Using
+        End Using
     End Sub
 
 End Class
