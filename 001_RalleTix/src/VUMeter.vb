@@ -101,6 +101,7 @@ Public Class VUMeter
                     End If
                     e.Graphics.FillRectangle(ledcolor, PosX, PosY, Widthx, Heightx)
                     e.Graphics.DrawRectangle(Pens.Black, PosX, PosY, Widthx, Heightx)
+                    ledcolor.Dispose()
 
                 Next
 
@@ -148,6 +149,7 @@ Public Class VUMeter
                     End If
                     e.Graphics.FillRectangle(ledcolor, PosX, PosY, Widthx, Heightx)
                     e.Graphics.DrawRectangle(Pens.Black, PosX, PosY, Widthx, Heightx)
+                    ledcolor.Dispose()
                 Next
 
         End Select
