@@ -165,13 +165,14 @@ Public Class exButton
             {New Single() {1, 0, 0, 0, 0},
              New Single() {0, 1, 0, 0, 0},
              New Single() {0, 0, 1, 0, 0},
-             New Single() {0, 0, 0, 1, beta, 0},
+             New Single() {0, 0, 0, beta, 0},
              New Single() {0, 0, 0, 0, 1}})
 
         attr2.SetColorMatrix(matrix2, Imaging.ColorMatrixFlag.Default, Imaging.ColorAdjustType.Bitmap)
         If Image_NotPressed IsNot Nothing Then
             g.DrawImage(_Image_NotPressed, Me.ClientRectangle, 0, 0, _Image_NotPressed.Width, _Image_NotPressed.Height, GraphicsUnit.Pixel, attr2)
         End If
+        attr2.Dispose()
 
         ' Figure out how big the string will be when it is drawn on the screen
         Dim textSize As SizeF = g.MeasureString(mText, Me.Font)
@@ -185,11 +186,15 @@ Public Class exButton
         Dim y As Single = Me.Height / 2 - textSize.Height / 2
         ' When disabled, the shadow and the text share one brush, ForeColor at alpha 40.
         If Enabled = False Then
+            BrushFont.Dispose()
+            BrushFont2.Dispose()
             BrushFont = New SolidBrush(Color.FromArgb(40, Me.ForeColor))
             BrushFont2 = BrushFont
         End If
         g.DrawString(mText, Me.Font, BrushFont, x + 1, y + 1)
         g.DrawString(mText, Me.Font, BrushFont2, x, y)
+        BrushFont.Dispose()
+        If BrushFont2 IsNot BrushFont Then BrushFont2.Dispose()
 
         attr = New Drawing.Imaging.ImageAttributes
         Dim matrix As Drawing.Imaging.ColorMatrix = New Imaging.ColorMatrix(New Single()() _
@@ -204,6 +209,7 @@ Public Class exButton
         If Image_Pressed IsNot Nothing Then
             g.DrawImage(_Image_Pressed, Me.ClientRectangle, 0, 0, _Image_Pressed.Width, _Image_Pressed.Height, GraphicsUnit.Pixel, attr)
         End If
+        attr.Dispose()
     End Sub
 
     Protected Overrides Sub OnPaint(ByVal e As System.Windows.Forms.PaintEventArgs)
