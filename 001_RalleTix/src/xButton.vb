@@ -158,6 +158,7 @@ Public Class xButton
 
 
         e.Graphics.FillRectangle(GpBrush, GpX, GpY, GpWx, GpHx)
+        GpBrush.Dispose()
 
 
 
@@ -166,10 +167,14 @@ Public Class xButton
         Dim MySize As SizeF = e.Graphics.MeasureString(Button_Text, Me.Font)
 
         Dim TextColorBrush As New SolidBrush(Color_TextDefault)
-        If _Checked Then TextColorBrush = New SolidBrush(Color_TextPressed)
+        If _Checked Then
+            TextColorBrush.Dispose()
+            TextColorBrush = New SolidBrush(Color_TextPressed)
+        End If
 
         ' The text is centred using its measured size in the current font.
         e.Graphics.DrawString(Button_Text, Me.Font, TextColorBrush, CSng((Me.Width / 2) - MySize.Width / 2), CSng((Me.Height / 2) - MySize.Height / 2))
+        TextColorBrush.Dispose()
 
         If ShowMirrorLight Then
             If IsRounded Then
@@ -185,9 +190,12 @@ Public Class xButton
                 myClipGraphic.AddLines(RPathTop.PathPoints)
                 myClipGraphic.AddLines(RPathBottom.PathPoints)
                 e.Graphics.SetClip(myClipGraphic)
+                myClipGraphic.Dispose()
             Else
 
-                e.Graphics.DrawRectangle(New Pen(Color.FromArgb(50, 50, 50)), Me.ClientRectangle)
+                Using OutlinePen As New Pen(Color.FromArgb(50, 50, 50))
+                    e.Graphics.DrawRectangle(OutlinePen, Me.ClientRectangle)
+                End Using
             End If
 
             Dim path As New System.Drawing.Drawing2D.GraphicsPath()
@@ -202,6 +210,8 @@ Public Class xButton
 
 
             e.Graphics.FillEllipse(brush, (-Me.Width()) / 1.1F, -Me.Height / 2.0F, Me.Width * 2.0F, Me.Height)
+            brush.Dispose()
+            path.Dispose()
             ' This clears any clip set for the rounded shape so later drawing is not limited by
             ' it.
             e.Graphics.ResetClip()
