@@ -25,6 +25,7 @@ Public Class xFaderVertical
         MGS
     End Enum
     Private _memPxY As Single
+    Private _dragRest As Single
     Private CurrentPointer As Single
     Private IsHiLite As Boolean = False
 
@@ -99,6 +100,7 @@ Public Class xFaderVertical
 
             ' Stores the moved cursor Y, so the first MouseMove measures from the button centre.
             _memPxY = e.Y + ddiff
+            _dragRest = 0
 
         End If
 
@@ -124,11 +126,12 @@ Public Class xFaderVertical
             _memPxY = e.Y
             ' With a range of 0 to 255 and a FaderHeight of 143 (control height 203), one pixel is
             ' about 1.78 units. Dragging up gives a negative my and raises the value.
-            Dim ddiff As Single = (_Max - _Min) / FaderHeight * my
+            Dim ddiff As Single = (_Max - _Min) / FaderHeight * my + _dragRest
 
-            ' Assigning a Single to an Integer rounds to the nearest integer, with halves going to
-            ' the even one.
-            _Value -= ddiff
+            ' Only whole units are applied; the fractional part is carried to the next move.
+            Dim stepValue As Integer = CInt(Math.Floor(ddiff))
+            _dragRest = ddiff - stepValue
+            _Value -= stepValue
 
             If _Value > _Max Then _Value = _Max
             If _Value < _Min Then _Value = _Min
@@ -193,7 +196,9 @@ Public Class xFaderVertical
                 Dim y As Single = ((FaderHeight - 3) / 10) * z + FaderTop
                 Dim x0 As Single = FaderWidth - (ScalaWidth / 2)
                 Dim X1 As Single = FaderWidth + (ScalaWidth / 2)
-                e.Graphics.DrawLine(New Pen(Color.FromArgb(50, 60, 50)), x0, y, X1, y)
+                Using scalePen As New Pen(Color.FromArgb(50, 60, 50))
+                    e.Graphics.DrawLine(scalePen, x0, y, X1, y)
+                End Using
             Next
 
 
@@ -204,9 +209,11 @@ Public Class xFaderVertical
             Bcolor = Color.FromArgb(0 * _AlphaValue, 0.5 * _AlphaValue, 0 * _AlphaValue)
             FColor = Color.FromArgb(40, 50, 60)
 
-            e.Graphics.FillRectangle(New SolidBrush(Bcolor), New Rectangle(FaderWidth - 3, FaderTop, 6, FaderHeight))
-            e.Graphics.DrawLine(New Pen(FColor), FaderWidth + 3, FaderTop, FaderWidth + 3, FaderTop + FaderHeight)
-            e.Graphics.DrawLine(New Pen(FColor), FaderWidth - 3, FaderTop + FaderHeight, FaderWidth + 3, FaderTop + FaderHeight)
+            Using grooveBrush As New SolidBrush(Bcolor), groovePen As New Pen(FColor)
+                e.Graphics.FillRectangle(grooveBrush, New Rectangle(FaderWidth - 3, FaderTop, 6, FaderHeight))
+                e.Graphics.DrawLine(groovePen, FaderWidth + 3, FaderTop, FaderWidth + 3, FaderTop + FaderHeight)
+                e.Graphics.DrawLine(groovePen, FaderWidth - 3, FaderTop + FaderHeight, FaderWidth + 3, FaderTop + FaderHeight)
+            End Using
 
 
             ' Distance from Max. Value = Max puts the button centre at FaderTop, and Value = Min
