@@ -85,6 +85,10 @@ Public Class xLED
         e.Graphics.FillEllipse(watter_pathBrush, X - W / 1.1F, Y - H / 2, W * 2, H)
 
         e.Graphics.ResetClip()
+        watter_pathBrush.Dispose()
+        watter.Dispose()
+        ssb_pathBrush.Dispose()
+        ssb.Dispose()
     End Sub
 
    
