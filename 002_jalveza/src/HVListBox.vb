@@ -118,7 +118,9 @@ Public Class HVListBox
 			If AY2 > 0 And AY < Me.Height Then
 
 				Dim AP As New RectangleF(HorizontalMargin, AY, Me.Width - (2 * HorizontalMargin), AY2)
-				e.Graphics.DrawString(A.Text, HeaderFont, New SolidBrush(Me.ForeColor), 10, AY)
+				Using HB As New SolidBrush(Me.ForeColor)
+					e.Graphics.DrawString(A.Text, HeaderFont, HB, 10, AY)
+				End Using
 				PaintArea(e.Graphics, A, AP)
 
 			End If
@@ -149,8 +151,11 @@ Public Class HVListBox
 				' itself grows by a third of that margin.
 				Dim A As Single = DefaultItemWidth / 100 * 35
 				Dim AH As Single = DefaultItemHeight / 100 * 35
-				g.DrawImage(My.Resources.Resources.btn_glow, ImX - A, ImY - AH, ImW + (A * 2), ImH + (AH * 2))
+				Using Glow As Image = My.Resources.Resources.btn_glow
+					g.DrawImage(Glow, ImX - A, ImY - AH, ImW + (A * 2), ImH + (AH * 2))
+				End Using
 
+				If Item.ItemImage Is Nothing Then Item.ItemImage = My.Resources.CueButton
 				g.DrawImage(Item.ItemImage, ImX - (A / 3), ImY - (AH / 3), ImW + ((A / 3) * 2), ImH + ((AH / 3) * 2))
 
 
@@ -165,7 +170,10 @@ Public Class HVListBox
 					TextX = TextX : TextY = ImY + (ImH / 2) - (ms.Height / 2)
 				End If
 
-				g.DrawString(Item.Text, F, New SolidBrush(Me.ForeColor), TextX, TextY)
+				Using TB As New SolidBrush(Me.ForeColor)
+					g.DrawString(Item.Text, F, TB, TextX, TextY)
+				End Using
+				F.Dispose()
 			Else
 
 				' The fallback image is stored on the item, so it stays after the first paint.
@@ -182,7 +190,9 @@ Public Class HVListBox
 				' The label is clipped to the image width plus half the spacing on each side, so
 				' long text cannot overlap the neighbouring items.
 				g.SetClip(New RectangleF(ImX - (HorizontalDistance / 2), TextY - 1, ImW + HorizontalDistance, ms.Height))
-				g.DrawString(Item.Text, Me.Font, New SolidBrush(Me.ForeColor), TextX, TextY)
+				Using TB As New SolidBrush(Me.ForeColor)
+					g.DrawString(Item.Text, Me.Font, TB, TextX, TextY)
+				End Using
 				g.ResetClip()
 
 			End If
@@ -204,8 +214,10 @@ Public Class HVListBox
 		Dim PAbsSchalterMasse As Single = (VsbHeight / 100) * PrzVsbHeight
 
 		Dim SchalterPos As Single
-		SchalterPos = ((VsbHeight - PAbsSchalterMasse) / (MaxValue - Me.Width)) * Value
-		g.FillRectangle(New SolidBrush(Color.FromArgb(30, Color.DarkBlue)), SchalterPos, PosY - 3, PAbsSchalterMasse, 8)
+		If MaxValue > Me.Width Then SchalterPos = ((VsbHeight - PAbsSchalterMasse) / (MaxValue - Me.Width)) * Value
+		Using SB As New SolidBrush(Color.FromArgb(30, Color.DarkBlue))
+			g.FillRectangle(SB, SchalterPos, PosY - 3, PAbsSchalterMasse, 8)
+		End Using
 	End Sub
 
 	Private Function FindArea(MouseY As Single) As HVListBoxHorizontalArea
@@ -222,13 +234,13 @@ Public Class HVListBox
 	End Function
 
 	''' <summary>
-	''' The index comes from the scrolled position; with ViewLeft 100, MouseX 70 and a step of 80,
-	''' 170 / 80 gives item 2.
+	''' The index comes from the scrolled position less the left margin; with ViewLeft 100, MouseX 70,
+	''' HorizontalMargin 5 and a step of 80, 165 / 80 gives item 2.
 	''' </summary>
 	Private Function FindItem(Area As HVListBoxHorizontalArea, MouseX As Single) As HVListBoxItem
 		Dim Idx As Integer
 
-		Dim AbsX As Single = Area.ViewLeft + MouseX
+		Dim AbsX As Single = Area.ViewLeft + MouseX - HorizontalMargin
 		Idx = Int(AbsX / (DefaultItemWidth + HorizontalDistance))
 
 		If Idx >= 0 And Idx <= Area.Items.Count - 1 Then
