@@ -30,7 +30,13 @@ Public Class LP_Button
     End Property
 
     Public Function Clone() As Object Implements System.ICloneable.Clone
-        Return MemberwiseClone()
+        Dim doc As New Xml.XmlDocument()
+        Dim n As Xml.XmlNode = doc.AppendChild(doc.CreateElement("Button"))
+        ToXML(n)
+        Dim copy As New LP_Button()
+        copy.FromXML(n)
+        copy.Checked = Checked
+        Return copy
     End Function
 
     Private Sub DradatoButton1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DradatoButton1.MouseDown
