@@ -20,6 +20,7 @@ Public Class ScalePanel
         Public mWidth As Single
         Public mHeight As Single
         Public mFontSize As Single
+        Public mFont As Font
     End Class
 
     Public Sub New()
@@ -109,7 +110,10 @@ Public Class ScalePanel
                 If TypeOf c.objControl Is Label Then
                     Dim fSize As Single = c.mFontSize * fscalew
                     Dim lb As Label = CType(c.objControl, Label)
-                    lb.Font = New Font(lb.Font.FontFamily, fSize)
+                    Dim newFont As New Font(lb.Font.FontFamily, fSize)
+                    lb.Font = newFont
+                    If c.mFont IsNot Nothing Then c.mFont.Dispose()
+                    c.mFont = newFont
                 End If
             Next
         End If
