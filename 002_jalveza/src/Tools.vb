@@ -15,6 +15,7 @@ Module Tools
         drPath.AddRectangle(New RectangleF(0, 0, ScreenWidth, ScreenHeight))
 
         Dim pthGrBrush As New PathGradientBrush(drPath)
+        drPath.Dispose()
         pthGrBrush.CenterColor = Color.FromArgb(255, ColorA)
         ' A single surround colour applies to every corner of the rectangle, so the fill darkens
         ' evenly from the centre outward.
