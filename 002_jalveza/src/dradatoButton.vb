@@ -52,7 +52,7 @@ Public Class dradatoButton
             SetStyle(ControlStyles.UserPaint, True)
             SetStyle(ControlStyles.OptimizedDoubleBuffer, False)
             SetStyle(ControlStyles.Opaque, True)
-            SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.ResizeRedraw Or Me.DoubleBuffered, True)
+            SetStyle(ControlStyles.UserPaint Or ControlStyles.AllPaintingInWmPaint Or ControlStyles.ResizeRedraw, True)
             UpdateStyles()
         Else
             DoubleBuffered = True
@@ -238,7 +238,9 @@ Public Class dradatoButton
             End Select
         End If
         If _Text <> "" And DrawTextBehindImage Then
-            e.Graphics.DrawString(_Text, fnt, New SolidBrush(Me.ForeColor), fx, fy)
+            Using br As New SolidBrush(Me.ForeColor)
+                e.Graphics.DrawString(_Text, fnt, br, fx, fy)
+            End Using
         End If
         If _Checked = False Then
             ' When hovered but no highlight image is set, the normal image is drawn, so hovering
@@ -259,7 +261,9 @@ Public Class dradatoButton
             End If
         End If
         If _Text <> "" And DrawTextBehindImage = False Then
-            e.Graphics.DrawString(_Text, fnt, New SolidBrush(Me.ForeColor), fx, fy)
+            Using br As New SolidBrush(Me.ForeColor)
+                e.Graphics.DrawString(_Text, fnt, br, fx, fy)
+            End Using
         End If
         ' The shading is dropped while hovered, which is what makes hover visible when there are
         ' no highlight images. Its alpha fades from 90 at top-left to 20 at bottom-right.
@@ -271,6 +275,7 @@ Public Class dradatoButton
             LineGBrush = New LinearGradientBrush(fpoint1, fpoint2, Color.FromArgb(90, 100, 100, 100), Color.FromArgb(20, 15, 15, 15))
 
             e.Graphics.FillRectangle(LineGBrush, Me.ClientRectangle)
+            LineGBrush.Dispose()
         End If
 
         ' This overlay is drawn last so it dims images and text alike, and it applies even over a
@@ -281,7 +286,9 @@ Public Class dradatoButton
             Dim fpoint2 As New PointF(CSng(Me.Width), CSng(Me.Height))
             LineGBrush = New LinearGradientBrush(fpoint1, fpoint2, Color.FromArgb(90, 30, 30, 30), Color.FromArgb(20, 15, 15, 15))
             e.Graphics.FillRectangle(LineGBrush, Me.ClientRectangle)
+            LineGBrush.Dispose()
         End If
+        fnt.Dispose()
 
     End Sub
     Private Sub dradatoButton_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter
