@@ -198,7 +198,9 @@ Public Class dradatoButtonMetroStyle
         Dim xPosText As Single = Me.Width - MaX.Width - 10.0F
         ' The title is right-aligned with a 10 px margin and shares the image's y so both line up.
         Dim yPostText As Single = Me.Height / 2.0R - MaX.Height / 2.0F - Me.Height * 0.1
-        e.Graphics.DrawString(_TextTitle, MyFontTitle, New SolidBrush(ForeColorTitle), xPosText, yPostText)
+        Using brTitle As New SolidBrush(ForeColorTitle)
+            e.Graphics.DrawString(_TextTitle, MyFontTitle, brTitle, xPosText, yPostText)
+        End Using
 
         ' Draw the Description
         Dim MaXDesc As SizeF = e.Graphics.MeasureString(_TextDescription, MyFontDescription)
@@ -206,15 +208,21 @@ Public Class dradatoButtonMetroStyle
         ' The description sits at the bottom with a 5% margin. Example: height 114, text height 13
         ' gives 114 - 13 - 5.7 = 95.3.
         Dim yPostTextDesc As Single = Me.Height - MaXDesc.Height - Me.Height * 0.05
-        e.Graphics.DrawString(_TextDescription, MyFontDescription, New SolidBrush(ForeColorDescription), xPosTextDesc, yPostTextDesc)
+        Using brDescription As New SolidBrush(ForeColorDescription)
+            e.Graphics.DrawString(_TextDescription, MyFontDescription, brDescription, xPosTextDesc, yPostTextDesc)
+        End Using
 
         ' Disabled
         If Not Enabled Then
             ' Alpha 150 of 255 dims rather than hides; it is drawn last so it covers image and
             ' text.
-            Dim si As New SolidBrush(Color.FromArgb(150, Color.Black))
-            e.Graphics.FillRectangle(si, Me.ClientRectangle)
+            Using si As New SolidBrush(Color.FromArgb(150, Color.Black))
+                e.Graphics.FillRectangle(si, Me.ClientRectangle)
+            End Using
         End If
+
+        MyFontTitle.Dispose()
+        MyFontDescription.Dispose()
 
     End Sub
 
