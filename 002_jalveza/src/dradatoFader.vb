@@ -151,20 +151,24 @@ Public Class dradatoFader
 
 
         If Not Enabled Then
+            BrushAboveValue.Dispose()
             BrushAboveValue = New SolidBrush(Color.FromArgb(69, 69, 69))
         End If
 
         e.Graphics.FillRectangle(BrushAboveValue, RandLeftRight, 0, Me.Width - RandLeftRight * 2, Top)
+        BrushAboveValue.Dispose()
 
         Dim FillColor As New SolidBrush(BackColorValue)
 
         If Not Enabled Then
+            FillColor.Dispose()
             FillColor = New SolidBrush(Color.FromArgb(69, 69, 69))
         End If
 
         ' The fill runs to the control's bottom edge, past the track end.
         Dim FillColorHeight As Single = Me.Height - Top
         e.Graphics.FillRectangle(FillColor, RandLeftRight, Top, Me.Width - RandLeftRight * 2, FillColorHeight)
+        FillColor.Dispose()
 
         Dim Hoehe As Single = MaxTop + MaxBottom
         Dim I As Image = My.Resources.Sliderbar_Disabled
