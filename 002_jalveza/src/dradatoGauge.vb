@@ -12,6 +12,7 @@ Public Class dradatoGauge
         ' The real tick rate is limited by the system timer resolution, not this interval.
         Tim.Interval = 1
         AddHandler Tim.Tick, AddressOf TimerTick
+        AddHandler Me.Disposed, Sub(s As Object, ev As EventArgs) Tim.Dispose()
 
     End Sub
 
@@ -53,7 +54,8 @@ Public Class dradatoGauge
             End If
 
         Catch ex As Exception
-
+            Tim.Enabled = False
+            Debug.Print("TimerTick: " & ex.ToString())
         End Try
     End Sub
 
