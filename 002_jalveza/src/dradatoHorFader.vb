@@ -39,6 +39,9 @@ Public Class dradatoHorFader
         ' A 6 px marker is centred on the fill edge, so it starts 3 px left of rec.Right.
         e.Graphics.FillRectangle(Brushes.LightBlue, rec.Right - 3, rec.Top, 6, rec.Height)
 
+        lgbGround.Dispose()
+        lgbListen.Dispose()
+
     End Sub
 
     Private mem As Single = 0
