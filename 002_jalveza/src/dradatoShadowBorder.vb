@@ -84,6 +84,8 @@ Public Class dradatoShadowBorder
         pgb4.SurroundColors = New Drawing.Color() {Color.FromArgb(255, _ColorOutside)}
         pgb4.CenterPoint = New Point(CInt(centerX), CInt(centerY))
         e.Graphics.FillPath(pgb4, gp4)
+        pgb1.Dispose() : pgb2.Dispose() : pgb3.Dispose() : pgb4.Dispose()
+        gp1.Dispose() : gp2.Dispose() : gp3.Dispose() : gp4.Dispose()
     End Sub
 
 End Class
