@@ -279,7 +279,7 @@ Public Class dradatoTimeline
             If e.Y > s Then
                 ' Momentum: the view keeps going five times the last per-move scroll delta. At 100
                 ' px/s, a last move of 20 px gives 0.2 s, so the target lies 1 s further on.
-                ScrollToLeftTime = _TimeLeft - (LastDeltaTime * 5)
+                ScrollToLeftTime = Max(0, _TimeLeft - (LastDeltaTime * 5))
                 STimer.Interval = 1
                 STimer.Enabled = True
             End If
@@ -295,7 +295,7 @@ Public Class dradatoTimeline
 
     Private Sub dradatoTimeline_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles Me.Paint
 
-        ' Easing toward a momentum target below zero can push _TimeLeft negative. Nothing is drawn
+        ' A negative TimeLeft is clamped here. Nothing is drawn
         ' before time 0.
         If _TimeLeft < 0 Then
             _TimeLeft = 0
@@ -337,6 +337,8 @@ Public Class dradatoTimeline
         Dim fromT As Double = (Int(_TimeLeft / Linestep) * Linestep) - Linestep
         Dim toT As Double = (Int((_TimeLeft + _TimeWidth) / Linestep) * Linestep) + Linestep
 
+        Dim scalaPen As New Pen(_ScalaLineColor)
+
         If MinorLineStep > 0 Then
 
             For t As Double = fromT To toT Step MinorLineStep
@@ -347,7 +349,7 @@ Public Class dradatoTimeline
 
                 Dim d As Single = TimeToPixel(ts - _TimeLeft)
 
-                g.DrawLine(New Pen(_ScalaLineColor), d, 5, d, 15)
+                g.DrawLine(scalaPen, d, 5, d, 15)
             Next
         End If
 
@@ -358,7 +360,7 @@ Public Class dradatoTimeline
 
             Dim d As Single = TimeToPixel(ts - _TimeLeft)
 
-            g.DrawLine(New Pen(_ScalaLineColor), d, 5, d, 20)
+            g.DrawLine(scalaPen, d, 5, d, 20)
 
             Dim cts As String = ctime.ToTimeCodeString
 
@@ -369,14 +371,20 @@ Public Class dradatoTimeline
             g.DrawString(cts, Font, Brushes.White, tzd, 25)
         Next
 
+        scalaPen.Dispose()
+
     End Sub
 
     Private Sub PaintAudio(ByVal g As Graphics)
-        g.DrawLine(New Pen(Color.FromArgb(150, 150, 150)), 0, 40, Width, 40)
+        Using scalePen As New Pen(Color.FromArgb(150, 150, 150))
+            g.DrawLine(scalePen, 0, 40, Width, 40)
+        End Using
 
         Dim my As Single = Height * 0.55F
 
-        g.DrawLine(New Pen(Color.FromArgb(80, 80, 80)), 0, my, Width, my)
+        Using splitPen As New Pen(Color.FromArgb(80, 80, 80))
+            g.DrawLine(splitPen, 0, my, Width, my)
+        End Using
 
         If Not _WaveImage Is Nothing Then
             ' The waveform is stretched to the audio length in pixels, starts at AudioStartTime,
@@ -422,6 +430,7 @@ Public Class dradatoTimeline
                 ' frames.
                 If _SongPosition = m.OnTime Then
                     mBrush.Color = Color.FromArgb(200, 0, 0)
+                    CueImage.Dispose()
                     CueImage = My.Resources.CueButton_Hot
                     If Not m.Enabled Then
                         mBrush.Color = Color.FromArgb(200, 0, 0)
@@ -446,6 +455,10 @@ Public Class dradatoTimeline
                     g.DrawImage(CueImage, PPosX, PPosY - 15, 40 * ScaleX, 40 * ScaleY)
                 End If
 
+                mPen.Dispose()
+                mBrush.Dispose()
+                CueImage.Dispose()
+
             End If
         Next
 
@@ -456,6 +469,7 @@ Public Class dradatoTimeline
 
         Dim yellowpen As New Pen(Brushes.Yellow, 2)
         g.DrawLine(yellowpen, px_pos, 0, px_pos, Height)
+        yellowpen.Dispose()
 
     End Sub
 
