@@ -84,6 +84,8 @@ Public Class dradatoUpDownControl
 
         e.Graphics.DrawImage(U_Image, New RectangleF(px_l, py_y, img_h, py_h))
         e.Graphics.DrawImage(D_Image, New RectangleF(px_r, py_y, img_h, py_h))
+        U_Image.Dispose()
+        D_Image.Dispose()
 
 
     End Sub
