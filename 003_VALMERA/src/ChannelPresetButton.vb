@@ -142,6 +142,7 @@ Public Class ChannelPresetButton
                     ColorBottom)
 
             pevent.Graphics.FillRectangle(MyBrush, Me.ClientRectangle)
+            MyBrush.Dispose()
         Else
             Dim MyBrush As New Drawing2D.LinearGradientBrush( _
                     New PointF(0.0F, 0.0F), _
@@ -150,6 +151,7 @@ Public Class ChannelPresetButton
                     _ColorBottomChecked)
 
             pevent.Graphics.FillRectangle(MyBrush, Me.ClientRectangle)
+            MyBrush.Dispose()
         End If
 
         ' The image is drawn square at 65% of the width and centred, whatever its aspect ratio.
@@ -169,17 +171,22 @@ Public Class ChannelPresetButton
         Dim sz As SizeF = pevent.Graphics.MeasureString(_Text1, Me.Font)
         Dim x1 As Single = (Me.Width / 2) - (sz.Width / 2)
         Dim y1 As Single = 2
-        pevent.Graphics.DrawString(_Text1, Me.Font, New SolidBrush(Me.ForeColor), x1, y1)
+        Using fb1 As New SolidBrush(Me.ForeColor)
+            pevent.Graphics.DrawString(_Text1, Me.Font, fb1, x1, y1)
+        End Using
 
         Dim sz2 As SizeF = pevent.Graphics.MeasureString(_Text2, Me.Font)
         Dim x2 As Single = (Me.Width / 2) - (sz2.Width / 2)
         Dim y2 As Single = (Me.Height - sz2.Height) - 2
-        pevent.Graphics.DrawString(_Text2, Me.Font, New SolidBrush(Me.ForeColor), x2, y2)
+        Using fb2 As New SolidBrush(Me.ForeColor)
+            pevent.Graphics.DrawString(_Text2, Me.Font, fb2, x2, y2)
+        End Using
 
         If _Selected Then
             Dim p As New Pen(Brushes.LightCyan, 2)
             ' With a 2px pen inset by 1, the border stays inside the client area.
             pevent.Graphics.DrawRectangle(p, 1, 1, Me.Width - 2, Me.Height - 2)
+            p.Dispose()
         End If
 
         ' This is drawn last so the translucent tint (alpha 100) covers the image, captions and
@@ -187,6 +194,7 @@ Public Class ChannelPresetButton
         If Not Me.Enabled Then
             Dim b As New SolidBrush(Color.FromArgb(100, 0, 50, 200))
             pevent.Graphics.FillRectangle(b, Me.ClientRectangle)
+            b.Dispose()
         End If
     End Sub
 
