@@ -329,7 +329,7 @@ Module Common
     End Sub
 
     Public Function InputBox(ByVal Prompt As String, ByVal AllowFullInput As Boolean, Optional ByVal Title As String = "", Optional ByVal DefaultText As String = "") As String
-        Dim frmInput As New frmInputBox()
+        Using frmInput As New frmInputBox()
         frmInput.Textbox1.AllowFullInput = AllowFullInput
         frmInput.Label1.Text = Prompt
         If Title = "" Then
@@ -342,6 +342,7 @@ Module Common
             Return ""
         End If
         Return frmInput.Textbox1.Text
+        End Using
     End Function
 
 
