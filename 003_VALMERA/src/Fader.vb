@@ -161,15 +161,16 @@ Public Class Fader
             Dim r As Single = Me.Width / 2 + 30 / 2
             e.Graphics.DrawLine(Pens.Black, l, y - 1, r, y - 1)
 
-            Dim p As New Pen(Color.FromArgb(150, 150, 250))
-            e.Graphics.DrawLine(p, l, y, r, y)
+            Using p As New Pen(Color.FromArgb(150, 150, 250))
+                e.Graphics.DrawLine(p, l, y, r, y)
+            End Using
         Next
 
         '3D Look
-        Dim bem As New Pen(Brushes.Black, 2)
-        Dim bms As New Pen(Color.FromArgb(20, 30, 20))
-        e.Graphics.DrawLine(bem, Me.Width / 2.0F - 1, 0 + LeftBound / 2, Me.Width / 2.0F - 1, Me.Height - LeftBound / 2)
-        e.Graphics.DrawLine(bms, Me.Width / 2.0F + 1, 0 + LeftBound / 2, Me.Width / 2.0F + 1, Me.Height - LeftBound / 2)
+        Using bem As New Pen(Brushes.Black, 2), bms As New Pen(Color.FromArgb(20, 30, 20))
+            e.Graphics.DrawLine(bem, Me.Width / 2.0F - 1, 0 + LeftBound / 2, Me.Width / 2.0F - 1, Me.Height - LeftBound / 2)
+            e.Graphics.DrawLine(bms, Me.Width / 2.0F + 1, 0 + LeftBound / 2, Me.Width / 2.0F + 1, Me.Height - LeftBound / 2)
+        End Using
 
         DrawBand(e.Graphics)
 
@@ -179,14 +180,17 @@ Public Class Fader
         ' bottom edge 2px above the control's bottom.
         Dim y1 As Single = (AvailableHeight / 1) * (1 - mValue)
 
-        Dim ms As New Drawing2D.LinearGradientBrush(New PointF(0, y1), _
+        Using ms As New Drawing2D.LinearGradientBrush(New PointF(0, y1), _
                                               New PointF(0, y1 + LeftBound), _
                                               Color.FromArgb(100, 0, 0, 0), _
                                               Color.FromArgb(100, 55, 155, 55))
-        e.Graphics.FillRectangle(ms, Me.Width / 2.0F - iw / 2, y1, iw, LeftBound)
+            e.Graphics.FillRectangle(ms, Me.Width / 2.0F - iw / 2, y1, iw, LeftBound)
+        End Using
 
-        e.Graphics.DrawRectangle(New Pen(Color.FromArgb(0, 100, 30)), _
+        Using frame As New Pen(Color.FromArgb(0, 100, 30))
+            e.Graphics.DrawRectangle(frame, _
                       Me.Width / 2.0F - iw / 2, y1, iw, LeftBound)
+        End Using
 
         e.Graphics.DrawLine(Pens.GreenYellow, Me.Width / 2.0F - iw / 2 + 3, y1, iw - 3, y1)
 
@@ -206,8 +210,9 @@ Public Class Fader
         Dim a1 As Single = Me.Height - Me.Height * _PresetMax
         Dim a2 As Single = Me.Height - Me.Height * _PresetMin
         Dim d As Single = a2 - a1
-        Dim b As New SolidBrush(Color.FromArgb(80, 0, 100, 0))
-        g.FillRectangle(b, 0, a1, Me.Width, d)
+        Using b As New SolidBrush(Color.FromArgb(80, 0, 100, 0))
+            g.FillRectangle(b, 0, a1, Me.Width, d)
+        End Using
 
     End Sub
 
