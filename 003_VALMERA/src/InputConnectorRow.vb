@@ -97,6 +97,7 @@ Public Class InputConnectorRow
         Me.cmbCommand1.Text = iconfig.Actions(0).Cmd
         Me.cmbCommand2.Text = iconfig.Actions(1).Cmd
         Me.ShowAction1()
+        Me.ShowAction2()
 
         Me.cmbParameter1.Text = iconfig.Actions(0).Param1
         Me.cmbParameter2.Text = iconfig.Actions(1).Param1
