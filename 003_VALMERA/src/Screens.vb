@@ -50,41 +50,49 @@ Module Screens
         If Not Screen_Programmer Is Nothing Then
             Screen_Programmer.Close()
             Screen_Programmer.Dispose()
+            Screen_Programmer.pnScreen.Dispose()
             Screen_Programmer = Nothing
         End If
         If Not Screen_Sequencer Is Nothing Then
             Screen_Sequencer.Close()
             Screen_Sequencer.Dispose()
+            Screen_Sequencer.pnScreen.Dispose()
             Screen_Sequencer = Nothing
         End If
         If Not Screen_TopView Is Nothing Then
             Screen_TopView.Close()
             Screen_TopView.Dispose()
+            Screen_TopView.pnScreen.Dispose()
             Screen_TopView = Nothing
         End If
         If Not Screen_ShowLib Is Nothing Then
             Screen_ShowLib.Close()
             Screen_ShowLib.Dispose()
+            Screen_ShowLib.pnScreen.Dispose()
             Screen_ShowLib = Nothing
         End If
         If Not Screen_DMXPatch Is Nothing Then
             Screen_DMXPatch.Close()
             Screen_DMXPatch.Dispose()
+            Screen_DMXPatch.pnScreen.Dispose()
             Screen_DMXPatch = Nothing
         End If
         If Not Screen_Dayplan Is Nothing Then
             Screen_Dayplan.Close()
             Screen_Dayplan.Dispose()
+            Screen_Dayplan.pnScreen.Dispose()
             Screen_Dayplan = Nothing
         End If
         If Not Screen_Weekplan Is Nothing Then
             Screen_Weekplan.Close()
             Screen_Weekplan.Dispose()
+            Screen_Weekplan.pnScreen.Dispose()
             Screen_Weekplan = Nothing
         End If
         If Not Screen_Yearplan Is Nothing Then
             Screen_Yearplan.Close()
             Screen_Yearplan.Dispose()
+            Screen_Yearplan.pnScreen.Dispose()
             Screen_Yearplan = Nothing
         End If
     End Sub
