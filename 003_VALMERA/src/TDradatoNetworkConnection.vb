@@ -195,6 +195,11 @@ Public Class TDradatoNetworkConnection
             ' An empty or loopback receiver address is never sent and returns False.
             If EmpfängerIP <> "" And EmpfängerIP <> "127.0.0.1" Then
                 Dim EndP As New IPEndPoint(System.Net.IPAddress.Parse(EmpfängerIP), Port)
+                If WaitForReply Then
+                    SyncLock lstMessages
+                        lstMessages.Add(New TMessages With {.OnTime = New TimeSpan(Now.Ticks).TotalSeconds, .EmpfängerIP = EmpfängerIP, .PaketType = MsgType, .TransmissionNummer = AktTransNumber})
+                    End SyncLock
+                End If
                 UDP.Send(SendData.ToArray, SendData.Count, EndP)
                 WaitState = False
 
@@ -331,7 +336,11 @@ Public Class TDradatoNetworkConnection
 
                     'Timeoutmap erstellen
                     Dim DeleteList As New List(Of TMessages)
-                    For Each Test As TMessages In lstMessages
+                    Dim Pending() As TMessages
+                    SyncLock lstMessages
+                        Pending = lstMessages.ToArray
+                    End SyncLock
+                    For Each Test As TMessages In Pending
 
                         Dim TimeDiff As Double = Zeit - Test.OnTime
                         ' Entries older than 5 s are timed out. Poll entries are dropped without a
@@ -351,15 +360,17 @@ Public Class TDradatoNetworkConnection
 
                     ' Removal happens after the loop because changing a list inside For Each over
                     ' it throws.
-                    For Each Test As TMessages In DeleteList
-                        lstMessages.Remove(Test)
-                    Next
+                    SyncLock lstMessages
+                        For Each Test As TMessages In DeleteList
+                            lstMessages.Remove(Test)
+                        Next
+                    End SyncLock
 
                 End If
 
             Catch ex As Exception
 
-                Exit While
+                System.Threading.Thread.Sleep(1)
             End Try
 
         End While
@@ -384,6 +395,10 @@ Public Class TDradatoNetworkConnection
                 Exit Sub
 
             End If
+
+            SyncLock lstMessages
+                lstMessages.RemoveAll(Function(m) m.EmpfängerIP = AbsenderIP AndAlso (m.PaketType Or &HFF) = PaketType)
+            End SyncLock
 
 
             Dim Data As New List(Of Byte)
