@@ -143,6 +143,10 @@ Public Class TWPSChannelList
                     If Adr.IsValid Then
                         ListByAdr(Adr.LongDMXAddress) = Nothing
                     End If
+                    If aF.ChannelFine > 0 Then
+                        Dim AdrFine As New FennoZa.DMXAddress(Fixture.DMXLine, Fixture.DMXAddress + aF.ChannelFine - 1)
+                        If AdrFine.IsValid Then ListByAdr(AdrFine.LongDMXAddress) = Nothing
+                    End If
                 End If
             Next
         Next
