@@ -261,6 +261,7 @@ Public Class TWPSChaser
     Public Sub Programmer_SelectSlot(ByVal UID As Integer, ByVal selected As Boolean)
         Dim s As TSlotValue = Programmer_GetSlot(UID)
         If s Is Nothing = True Then Exit Sub
+        If Akt_Slots(UID) Is Nothing Then Akt_Slots(UID) = s
         s.Selected = selected
     End Sub
 
