@@ -20,6 +20,7 @@ Public Class frmDMXPatch
         ' The handler receives selections made elsewhere in the engine.
         AddHandler Common.ENGINE.AfterSelectAggregats, AddressOf SelectionChanged
         AddHandler MyTimer.Tick, AddressOf Timer_Tick
+        AddHandler Me.Disposed, AddressOf ReleaseEngineHooks
 
         FillComboUniverse()
 
@@ -29,6 +30,15 @@ Public Class frmDMXPatch
     End Sub
 
     Private MyTimer As New Timer
+    Private LastCMS As ContextMenuStrip
+
+    Private Sub ReleaseEngineHooks(ByVal sender As Object, ByVal e As System.EventArgs)
+        RemoveHandler Common.ENGINE.AfterSelectAggregats, AddressOf SelectionChanged
+        MyTimer.Stop()
+        MyTimer.Dispose()
+        If LastCMS IsNot Nothing Then LastCMS.Dispose()
+    End Sub
+
     Private Sub Timer_Tick(ByVal sender As Object, ByVal e As System.EventArgs)
         'DMX Value Show
         If chkShowDMXValues.Checked Then pDraw.Refresh()
@@ -206,7 +216,9 @@ Public Class frmDMXPatch
             Dim AnotherDMXLine As Integer = 1
             If AktDMXLine = 0 Then AnotherDMXLine = 2
 
+            If LastCMS IsNot Nothing Then LastCMS.Dispose()
             Dim CMS As New ContextMenuStrip
+            LastCMS = CMS
             CMS.Items.Add("Swap selected components to DMX-Line " & AnotherDMXLine, Nothing, AddressOf SwapLine)
             CMS.Show(Control.MousePosition)
 
@@ -374,10 +386,12 @@ Public Class frmDMXPatch
 
     End Sub
     Private Function FindFixture(ByVal x As Single, ByVal y As Single) As TFixture
-        ' The last pixel row or column gives index 16 or 32, past the grid, so the address is
-        ' checked before the lookup.
+        ' The last pixel row or column gives index 16 or 32, past the grid, so it is folded onto
+        ' the last cell; the address is still checked before the lookup.
         Dim xI As Integer = Int(NumCellX / (pDraw.Width - 1) * x)
         Dim yI As Integer = Int(NumCellY / (pDraw.Height - 1) * y)
+        If xI = NumCellX Then xI = NumCellX - 1
+        If yI = NumCellY Then yI = NumCellY - 1
         Dim DMXBuffer As Integer = 1 + xI + (yI * NumCellX)
 
 
