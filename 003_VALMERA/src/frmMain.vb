@@ -400,13 +400,18 @@ Public Class frmMain
 
 
         Dim wecsList As New List(Of String)
+        Dim wecsNodeIndex As New List(Of Integer)
+        Dim nodeIndex As Integer = -1
         Dim WecsText As String = ""
         For Each wecs In ENGINE.Network.AllFoundWECS_Nodes
+            nodeIndex += 1
             If wecs.Type = TNetwork.WECSTYPES.WECS1024 Or wecs.Type = TNetwork.WECSTYPES.WECS512 Or wecs.Type = TNetwork.WECSTYPES.WECS1024_Rentelin Or wecs.Type = TNetwork.WECSTYPES.WECS512_Rentelin Then
+                WecsText = ""
                 If wecs.Type = TNetwork.WECSTYPES.WECS1024 Then WecsText = "WECS II 1024"
                 If wecs.Type = TNetwork.WECSTYPES.WECS512 Then WecsText = "WECS II 512"
                 WecsText = WecsText & " @ " & wecs.IPAddress & " [" & wecs.GeräteName & "]"
                 wecsList.Add(WecsText)
+                wecsNodeIndex.Add(nodeIndex)
             End If
         Next
         ' The list is rebuilt only when the count changes. If the same number of controllers shows
@@ -417,9 +422,9 @@ Public Class frmMain
                 wecsCB.Items.Add(zeile)
             Next
         End If
-        ' The combo index goes straight to SetWecsIndex, which indexes AllFoundWECS_Nodes. The two
-        ' line up only while every found node is one of the four listed types.
-        If wecsCB.SelectedIndex >= 0 And wecsCB.SelectedIndex <> ENGINE.Network.CurrentWecsIndex Then ENGINE.Network.SetWecsIndex(wecsCB.SelectedIndex)
+        ' The combo index is mapped to the node's position in AllFoundWECS_Nodes before it goes to
+        ' SetWecsIndex, so nodes of other types are skipped.
+        If wecsCB.SelectedIndex >= 0 AndAlso wecsCB.SelectedIndex < wecsNodeIndex.Count AndAlso wecsNodeIndex(wecsCB.SelectedIndex) <> ENGINE.Network.CurrentWecsIndex Then ENGINE.Network.SetWecsIndex(wecsNodeIndex(wecsCB.SelectedIndex))
 
 
         Dim wecs1024 As TWECS = Nothing
@@ -598,6 +603,8 @@ Public Class frmMain
             FromImage.Dispose()
             FromImage = Nothing
         Catch ex As Exception
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation)
+            Exit Sub
         End Try
 
         Dim obj As New TLivePanelPicture() With {.Left = lpx, .Top = lpy, .Width = 80, .Height = 30, .Enabled = False, .Selected = True}
@@ -1056,6 +1063,7 @@ Public Class frmMain
     Private Sub Button1_Click(sender As System.Object, e As System.EventArgs) Handles Button1.Click
         Dim dev As FennoZa.RDMDevice
         dev = PROJECT.RDMDevices(0)
+        RemoveHandler dev.RDM_COMMAND, AddressOf SendReceiveRDM
         AddHandler dev.RDM_COMMAND, AddressOf SendReceiveRDM
 
         Dim suc As Boolean = dev.Start_ReadParameter(0, "50.50.50.50.50.00")
@@ -1109,6 +1117,7 @@ Public Class frmMain
     ''' the user asked for. The next timer tick overwrites Checked with what the controller reports.
     ''' </summary>
     Private Sub chkTimeplanerEnabled_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles chkTimeplanerEnabled.MouseUp
+        If ENGINE.Network.Connection Is Nothing Then Exit Sub
         Dim send As New List(Of Byte)
 
         If chkTimeplanerEnabled.Checked = False Then
