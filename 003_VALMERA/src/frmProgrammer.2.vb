@@ -185,6 +185,7 @@ Partial Public Class frmProgrammer
                     End If
 
                     p.Checked = slot.Selected
+                    p.Selected = False
 
                     Dim fkt As TFunction = Common.ENGINE.CHANNELLIST.PFunction(AktFunctionTypes(realindex).UID)
                     If fkt IsNot Nothing Then 'nur bei masterslider nicht immer nothing!
