@@ -74,16 +74,18 @@ Public Class frmSequencer
     End Sub
 
     Private Sub SetCurrentSequence(ByVal vData As TEffect_Sequence)
-        Common.ENGINE.AktSequence = vData
         ' Removing before adding keeps a single subscription when the same sequence is set again.
-        RemoveHandler Common.ENGINE.AktSequence.SongpositionChanged, AddressOf Sequence_SongpositionChanged
-        RemoveHandler Common.ENGINE.AktSequence.HomeAllAfterStopSequence, AddressOf Sequence_HomeAllAfterSequenceEnd
+        If Not Common.ENGINE.AktSequence Is Nothing Then
+            RemoveHandler Common.ENGINE.AktSequence.SongpositionChanged, AddressOf Sequence_SongpositionChanged
+            RemoveHandler Common.ENGINE.AktSequence.HomeAllAfterStopSequence, AddressOf Sequence_HomeAllAfterSequenceEnd
+        End If
+        Common.ENGINE.AktSequence = vData
         AddHandler Common.ENGINE.AktSequence.SongpositionChanged, AddressOf Sequence_SongpositionChanged
         AddHandler Common.ENGINE.AktSequence.HomeAllAfterStopSequence, AddressOf Sequence_HomeAllAfterSequenceEnd
 
         ' The scroll range allows one second past the sequence end. A 60 s sequence with a 10 s
         ' view gives (60 - 10 + 1) * 25 = 1275.
-        HScrollBar1.Maximum = (Common.ENGINE.AktSequence.SequenceLenght - TimeWidth + 1) * 25
+        HScrollBar1.Maximum = Math.Max(0, CInt((Common.ENGINE.AktSequence.SequenceLenght - TimeWidth + 1) * 25))
         EditEnabled = True
 
         Common.ENGINE.AktSequence.InitAudio(Common.ENGINE.CurrentProjectPath)
@@ -123,6 +125,7 @@ Public Class frmSequencer
 
         Dim B As New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, pTime.Height), Color.FromArgb(0, 66, 96), Color.FromArgb(0, 74, 108))
         e.Graphics.FillRectangle(B, pTime.ClientRectangle)
+        B.Dispose()
         If Common.ENGINE.AktSequence Is Nothing Then Exit Sub
 
         Dim mStepWidth As Double = Me.GetStepWidth
@@ -194,6 +197,7 @@ Public Class frmSequencer
         If pDraw.Height <= 0 Then Exit Sub
         Dim B As New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Me.pDraw.Height), Color.FromArgb(0, 96, 140), Color.FromArgb(0, 66, 96))
         e.Graphics.FillRectangle(B, pAudio.ClientRectangle)
+        B.Dispose()
         If Common.ENGINE.AktSequence Is Nothing Then Exit Sub
 
         Dim lenght As Double = Common.ENGINE.AktSequence.AudioLenght
@@ -256,6 +260,7 @@ Public Class frmSequencer
 
         Dim B As New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Me.pDraw.Height), Color.FromArgb(0, 96, 140), Color.FromArgb(0, 66, 96))
         e.Graphics.FillRectangle(B, pDraw.ClientRectangle)
+        B.Dispose()
 
         If Common.ENGINE.AktSequence Is Nothing Then
             Paint_NoSequence(e.Graphics)
@@ -311,6 +316,7 @@ Public Class frmSequencer
         Dim r As New RectangleF(X, Y, W - X, H - Y)
         Dim B As New SolidBrush(Color.FromArgb(80, Color.Yellow))
         g.FillRectangle(B, r)
+        B.Dispose()
 
     End Sub
 
@@ -378,13 +384,20 @@ Public Class frmSequencer
         g.ResetClip()
 
         'Mute
-        If B.Mute Then g.FillRectangle(New SolidBrush(Color.FromArgb(150, 10, 10, 10)), X, Y, W, H)
+        If B.Mute Then
+            Using MB As New SolidBrush(Color.FromArgb(150, 10, 10, 10))
+                g.FillRectangle(MB, X, Y, W, H)
+            End Using
+        End If
 
         'Block selected |
         If B.Selected Then
             g.DrawLine(Pens.Yellow, X, 0, X, pDraw.Height)
             g.DrawLine(Pens.Yellow, X + W, 0, X + W, pDraw.Height)
         End If
+        SB.Dispose()
+        P.Dispose()
+        GB.Dispose()
 
 
     End Sub
@@ -490,7 +503,7 @@ Public Class frmSequencer
                         ' DragEventArgs gives screen coordinates.
                         MousePos = pDraw.PointToClient(MousePos)
                         Dim tim As Double = Me.PixelToTime(MousePos.X) + Me.TimeLeft
-                        AddEffectToSequence(tim, MousePos.Y, Eff)
+                        AddEffectToSequence(tim, MousePos.Y + Me.VScrollBar1.Value, Eff)
                     ElseIf TypeOf DraggedObject.Tag Is TEffect_Sequence Then
 
                         Call SetCurrentSequence(DirectCast(DraggedObject.Tag, TEffect_Sequence))
@@ -570,7 +583,7 @@ Public Class frmSequencer
                     ' Loading audio sets the sequence length to the audio length and rescales the
                     ' scroll range.
                     Common.ENGINE.AktSequence.SequenceLenght = Common.ENGINE.AktSequence.AudioLenght
-                    HScrollBar1.Maximum = ((Common.ENGINE.AktSequence.SequenceLenght) - TimeWidth + 1) * 25
+                    HScrollBar1.Maximum = Math.Max(0, CInt(((Common.ENGINE.AktSequence.SequenceLenght) - TimeWidth + 1) * 25))
                     ShowValues()
                 End If
 
@@ -691,6 +704,7 @@ Public Class frmSequencer
         ' it.
         Dim g As Graphics = pTime.CreateGraphics
         g.DrawLine(Pens.Yellow, e.X, 0, e.X, pTime.Height)
+        g.Dispose()
 
         If e.Button = Windows.Forms.MouseButtons.Left Then
 
@@ -956,6 +970,7 @@ Public Class frmSequencer
         Me.ShowValues()
 
         Dim maxi As Integer = (Common.ENGINE.AktSequence.SequenceLenght - Me.TimeWidth + 1) * 25
+        If maxi < 0 Then maxi = 0
         Me.HScrollBar1.Maximum = maxi
         Me.RefreshAll()
     End Sub
