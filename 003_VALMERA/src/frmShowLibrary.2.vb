@@ -180,11 +180,12 @@ Partial Public Class frmShowLibrary
 
         Try
             FI = New IO.FileInfo(IO.Path.Combine(AktProjectPath.FullName, Newfilename))
-            ' If the copy throws, the error is ignored and the audio effect below is still added
-            ' with this destination path.
-            Copyfiles.CopyTo(FI.FullName, True)
+            ' If the copy throws, the error is reported and no audio effect is added.
+            If Copyfiles.FullName <> FI.FullName Then Copyfiles.CopyTo(FI.FullName, True)
         Catch ex As Exception
             'File is in use or File are not found
+            MsgBox("The audio file could not be copied: " & ex.Message, MsgBoxStyle.Exclamation)
+            Exit Sub
         End Try
 
 
@@ -236,6 +237,8 @@ Partial Public Class frmShowLibrary
 
         Catch ex As Exception
             'error
+            MsgBox("The show file could not be copied: " & ex.Message, MsgBoxStyle.Exclamation)
+            Exit Sub
         End Try
 
 
@@ -245,6 +248,9 @@ Partial Public Class frmShowLibrary
 
                 Try
 
+                    ' The copy runs first, so a failed copy adds no audio effect.
+                    Audiofile1.CopyTo(DestAudioFile.FullName, True)
+
                     ' Add Audioeffect to Project
                     Dim Audio As New TEffect_Audio
                     Audio.Name = DestAudioFile.Name
@@ -252,11 +258,8 @@ Partial Public Class frmShowLibrary
                     Audio.ParentGUID = AktGroup.GUID
                     PROJECT.Effects.Add(Audio)
 
-                    ' The effect is added before the copy, so it stays in the project even when
-                    ' the copy throws.
-                    Audiofile1.CopyTo(DestAudioFile.FullName, True)
-
                 Catch ex As Exception
+                    MsgBox("The audio file could not be copied: " & ex.Message, MsgBoxStyle.Exclamation)
                 End Try
             Next
         End If
