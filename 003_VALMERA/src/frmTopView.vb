@@ -136,6 +136,12 @@ Public Class frmTopView
                         Next
                     End If
 
+                    For Each OldAgg As TWPSAggregat In Common.PROJECT.Aggregats
+                        For Each OldFix As FennoZa.TFixture In OldAgg.TempListFixtures
+                            OldFix.RDM_Devices.Remove(Dev)
+                        Next
+                    Next
+
                     Fix.RDM_Devices.Add(Dev)
                     Dev.ConnectedFixtureGUID = Fix.FixGUID
 
@@ -375,6 +381,7 @@ Public Class frmTopView
     Private Sub pDraw_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pDraw.Paint
         Dim Back As New System.Drawing.Drawing2D.LinearGradientBrush(New Point(0, 0), New Point(0, Me.pDraw.Height), Color.FromArgb(0, 35, 51), Color.FromArgb(0, 5, 0))
         e.Graphics.FillRectangle(Back, Me.pDraw.ClientRectangle)
+        Back.Dispose()
 
         ' The height in cm follows from the pixel height at the same cm-per-pixel scale as the
         ' width, so grid cells stay square. This happens on every paint.
@@ -455,10 +462,13 @@ Public Class frmTopView
         ' The valve fill grows upward from 0.95 of the group height.
         Dim T3 As Single = (sT + (sH * 0.75F)) + (sH * 0.2F) - H3
 
+        Dim FramePen As New Pen(Color.FromArgb(80, 90, 100))
+
         If Agg.ShowLightColor Then
             'Paint Background
             Dim BackBrush As New SolidBrush(BackColor)
             g.FillRectangle(BackBrush, sL, sT, sW, sH)
+            BackBrush.Dispose()
         Else
             g.FillRectangle(Brushes.Black, sL, sT, sW, sH)
         End If
@@ -469,7 +479,8 @@ Public Class frmTopView
             g.FillRectangle(Brushes.Black, R1)
             Dim Pump1Brush As New System.Drawing.Drawing2D.LinearGradientBrush(New PointF(R1.X, R1.Y), New PointF(R1.X + R1.Width, R1.Y), Color.FromArgb(255, 200, 190, 100), Color.FromArgb(255, 100, 95, 50))
             g.FillRectangle(Pump1Brush, R1.X, T1, R1.Width, H1)
-            g.DrawRectangle(New Pen(Color.FromArgb(80, 90, 100)), R1)
+            Pump1Brush.Dispose()
+            g.DrawRectangle(FramePen, R1)
         End If
 
         If Agg.ShowPumpSpeed Then
@@ -478,16 +489,18 @@ Public Class frmTopView
             g.FillRectangle(Brushes.Black, R2)
             Dim Pump2Brush As New System.Drawing.Drawing2D.LinearGradientBrush(New PointF(R2.X, R2.Y), New PointF(R2.X + R2.Width, R2.Y), Color.FromArgb(255, 200, 190, 100), Color.FromArgb(255, 100, 95, 50))
             g.FillRectangle(Pump2Brush, R2.X, T2, R2.Width, H2)
-            g.DrawRectangle(New Pen(Color.FromArgb(80, 90, 100)), R2)
+            Pump2Brush.Dispose()
+            g.DrawRectangle(FramePen, R2)
         End If
 
         If Agg.ShowValve Then
             'Paint Valve
-            Dim R3 As New Rectangle(sL + 3, (sT + (sH * 0.75F)), (sW * 0.2F) + (sW * 0.15F), (sW * 0.2F))
+            Dim R3 As New Rectangle(sL + 3, (sT + (sH * 0.75F)), (sW * 0.2F) + (sW * 0.15F), (sH * 0.2F))
             g.FillRectangle(Brushes.Black, R3)
             Dim ValveBrush As New System.Drawing.Drawing2D.LinearGradientBrush(New PointF(R3.X, R3.Y), New PointF(R3.X + R3.Width, R3.Y), Color.FromArgb(255, 200, 190, 100), Color.FromArgb(255, 100, 95, 50))
             g.FillRectangle(ValveBrush, R3.X, T3, R3.Width, H3)
-            g.DrawRectangle(New Pen(Color.FromArgb(80, 90, 100)), R3)
+            ValveBrush.Dispose()
+            g.DrawRectangle(FramePen, R3)
         End If
 
         If Agg.ShowPanTilt Then
@@ -507,18 +520,22 @@ Public Class frmTopView
             g.DrawLine(Pens.White, xPos, yPos - PT_CrossesSize, xPos, yPos + PT_CrossesSize)
         End If
 
-        g.DrawRectangle(New Pen(Color.FromArgb(80, 90, 100)), sL, sT, sW, sH)
+        g.DrawRectangle(FramePen, sL, sT, sW, sH)
+        FramePen.Dispose()
 
         If (Agg.Selected) Then
             Dim newColor As Color = Color.Red
             If (Agg.HasFocus) Then newColor = Color.Yellow
 
-            g.DrawRectangle(New Pen(newColor), sL, sT, sW, sH)
+            Dim SelPen As New Pen(newColor)
+            g.DrawRectangle(SelPen, sL, sT, sW, sH)
+            SelPen.Dispose()
 
             'Draw the Selection index:
             Dim size As SizeF = g.MeasureString(Agg.SelectedIndex, ScaleFont)
             Dim Brush As New SolidBrush(newColor)
             g.DrawString(Agg.SelectedIndex, ScaleFont, Brush, sL + sW - size.Width, sT + sH - size.Height)
+            Brush.Dispose()
         End If
 
         'Paint Name
@@ -529,7 +546,9 @@ Public Class frmTopView
         Dim TextColor As Color = Color.White
         If Agg.Selected Then TextColor = Color.Red
 
-        g.DrawString(NameStr, ScaleFont, New SolidBrush(TextColor), sL + (sW / 2.0F) - (Size2.Width / 2.0F), sT + sH + 2)
+        Dim TextBrush As New SolidBrush(TextColor)
+        g.DrawString(NameStr, ScaleFont, TextBrush, sL + (sW / 2.0F) - (Size2.Width / 2.0F), sT + sH + 2)
+        TextBrush.Dispose()
 
         Dim HasRDM_Devices As Boolean = False
         For Each Fix As TFixture In Agg.TempListFixtures
@@ -615,6 +634,7 @@ Public Class frmTopView
 
     Private Sub DrawGrid(ByVal g As Graphics)
         Dim GridColor As Color = Color.FromArgb(40, 40, 40)
+        Dim GridPen As New Pen(GridColor)
         Dim StepCM As Single = Me.GetStepWidth
 
         ' Starts one step before the left edge, snapped to a multiple of the step, and ends two
@@ -625,7 +645,7 @@ Public Class frmTopView
 
         For gX As Single = To_cmX To Till_cmX Step StepCM
             Dim px As Single = Me.CentiToPixel(gX - Me.ViewLeft)
-            g.DrawLine(New Pen(GridColor), px, 0, px, Me.pDraw.Height)
+            g.DrawLine(GridPen, px, 0, px, Me.pDraw.Height)
         Next
 
         Dim To_cmY As Single = (Int(Me.ViewTop / StepCM) * StepCM) - StepCM
@@ -633,8 +653,10 @@ Public Class frmTopView
 
         For gY As Single = To_cmY To Till_cmY Step StepCM
             Dim py As Single = Me.CentiToPixel(gY - Me.ViewTop)
-            g.DrawLine(New Pen(GridColor), 0, py, Me.pDraw.Width, py)
+            g.DrawLine(GridPen, 0, py, Me.pDraw.Width, py)
         Next
+
+        GridPen.Dispose()
 
     End Sub
 
@@ -689,6 +711,8 @@ Public Class frmTopView
 
         g.DrawLine(Pens.Red, Pos_X, 10, Pos_X, 40)
         g.DrawLine(Pens.Red, 10, Pos_Y, 60, Pos_Y)
+        BackBrush.Dispose()
+        TextBrush.Dispose()
 
     End Sub
 
@@ -718,6 +742,7 @@ Public Class frmTopView
         Dim sH As Single = Me.CentiToPixel(Me.SelectionFrame.Height)
 
         g.FillRectangle(SelectBrush, sL, sT, sW, sH)
+        SelectBrush.Dispose()
 
     End Sub
 
@@ -777,6 +802,7 @@ Public Class frmTopView
                 If (Mid.X >= F.Left) And (Mid.X <= F.Right) And (Mid.Y >= F.Top) And (Mid.Y <= F.Bottom) Then
                     If Not (Agg.Selected) Then
                         Agg.Selected = True
+                        Agg.SelectedIndex = AktSelectionIndex + 1
                         AktSelectionIndex += 1
                     End If
                 End If
