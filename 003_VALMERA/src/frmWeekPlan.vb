@@ -64,6 +64,7 @@ Public Class frmWeekPlan
             Dim ItemBounds As RectangleF = New RectangleF(LeftTimeLine, Y, ItemWidth, ItemHight)
             Dim ItemBrush As New SolidBrush(Color.FromArgb(240, 60, 70, 80))
             e.Graphics.FillRectangle(ItemBrush, ItemBounds)
+            ItemBrush.Dispose()
 
             If i.DayplanGUID <> "" Then
                 Dim tmpDayPlan As TDayplan = GetDayplan(i.DayplanGUID)
@@ -73,6 +74,9 @@ Public Class frmWeekPlan
             End If
         Next
         My.Application.ChangeCulture("de-DE")
+        f.Dispose()
+        SmallF.Dispose()
+        b.Dispose()
     End Sub
 
     Private Sub PaintPleaseDrop(ByVal g As Graphics)
@@ -82,6 +86,7 @@ Public Class frmWeekPlan
         Dim X As Single = pDraw.Width / 2 - SM.Width / 2
         Dim Y As Single = pDraw.Height / 2 - SM.Height / 2
         g.DrawString(s, f, Brushes.SlateBlue, X, Y)
+        f.Dispose()
     End Sub
 
     Private Sub DrawDayPlanEvents(ByVal g As Graphics, ByVal DP As TDayplan, ByVal R As RectangleF)
@@ -127,8 +132,11 @@ Public Class frmWeekPlan
                 ItemColor1, ItemColor2)
 
             g.FillRectangle(ItemBrush, p1, ItemTop, ItemLenght, ItemHight)
+            ItemBrush.Dispose()
 
         Next
+        f.Dispose()
+        b.Dispose()
     End Sub
 
     Private Function GetDayplan(ByVal GUID As String) As TDayplan
@@ -198,9 +206,12 @@ Public Class frmWeekPlan
 
                 Dim Dest As Point = pDraw.PointToClient(New Point(e.X, e.Y))
                 Dim DestItem As TWeekplanItem = GetDestinationItem(Dest.X, Dest.Y)
-                ' A day plan dropped outside every row is ignored. Only the GUID is set here,
-                ' while Remove clears both GUID and name.
-                If DestItem IsNot Nothing Then DestItem.DayplanGUID = AktDayPlan.GUID
+                ' A day plan dropped outside every row is ignored. Both GUID and name are set here,
+                ' as Remove clears both GUID and name.
+                If DestItem IsNot Nothing Then
+                    DestItem.DayplanGUID = AktDayPlan.GUID
+                    DestItem.DayplanName = AktDayPlan.Name
+                End If
 
                 pDraw.Refresh()
             End If
