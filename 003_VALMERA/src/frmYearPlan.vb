@@ -58,6 +58,7 @@ Public Class frmYearPlan
         Dim dx As Single = Me.pDraw.Width / 2 - SF.Width / 2
         Dim dy As Single = Me.pDraw.Height / 2 - SF.Height / 2
         g.DrawString(txt, F1, System.Drawing.Brushes.SlateBlue, dx, dy)
+        F1.Dispose()
     End Sub
 
 #End Region
@@ -140,7 +141,7 @@ Public Class frmYearPlan
 
         Dim YearplanDate As String = "--.--.----"
         ' Shows the placeholder when the cursor isn't on a valid date.
-        If Me.CursorDate.Year > 2000 Then
+        If Me.CursorDate.Year >= 2000 Then
             YearplanDate = Me.CursorDate.ToShortDateString()
         End If
 
@@ -148,6 +149,12 @@ Public Class frmYearPlan
         g.DrawString(YearplanDate, FYPlan, brYPlan, Me.pDraw.Width - sfDateActual.Width, 30)
 
         My.Application.ChangeCulture("de-DE")
+        FDays.Dispose()
+        brText.Dispose()
+        brWeekdayBG.Dispose()
+        brSundayBG.Dispose()
+        FYPlan.Dispose()
+        brYPlan.Dispose()
 
     End Sub
 
@@ -180,6 +187,7 @@ Public Class frmYearPlan
             Dim brPaint As New Drawing2D.LinearGradientBrush(New PointF(x, y), New PointF(x, y + CellHeight), bc1, bc2)
 
             g.FillRectangle(brPaint, x, y, CellWidth, CellHeight)
+            brPaint.Dispose()
             g.DrawRectangle(System.Drawing.Pens.SlateGray, x, y, CellWidth, CellHeight)
 
             Dim sTxt As String = YPItem.EventName
@@ -200,6 +208,7 @@ Public Class frmYearPlan
             g.DrawString(sWeekDayPlan, EventFont, System.Drawing.Brushes.White, x, y)
 
         Next
+        EventFont.Dispose()
 
     End Sub
 
@@ -436,11 +445,11 @@ Public Class frmYearPlan
         Dim nDay As Integer = Int(31 / CalcWidth * dx) + 1
         Dim nMonth As Integer = Int(12 / CalcHeight * dy) + 1
 
-        If nDay < 1 Then nDay = 1
-        If nDay > 31 Then nDay = 31
+        If nDay < 1 Then Return Nothing
+        If nDay > 31 Then Return Nothing
 
-        If nMonth < 1 Then nMonth = 1
-        If nMonth > 12 Then nMonth = 12
+        If nMonth < 1 Then Return Nothing
+        If nMonth > 12 Then Return Nothing
 
         Dim sDate As String = Format(nDay, "00") & "." & Format(nMonth, "00") & "." & AktYearPlan.Yearnumber
         ' Days past a month's end (columns 29 to 31) don't parse as dates, so they also give the
