@@ -84,7 +84,7 @@ Public Class TLivePanelButton
     Public Property BackColor As Color
         Set(value As Color)
             Me._BackColor = value
-            VisibleObject.BackColor = value
+            If Not VisibleObject.Checked Then VisibleObject.BackColor = value
         End Set
         Get
             Return Me._BackColor
@@ -104,7 +104,7 @@ Public Class TLivePanelButton
     Public Property ForeColor As Color
         Set(value As Color)
             Me._ForeColor = value
-            VisibleObject.ForeColor = value
+            If Not VisibleObject.Checked Then VisibleObject.ForeColor = value
         End Set
         Get
             Return Me._ForeColor
