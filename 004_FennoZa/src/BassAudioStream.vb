@@ -117,6 +117,7 @@ Public Class BassAudioStream
 
             End If
             Bass.BASS_StreamFree(ScanChan)
+            Bass.BASS_MusicFree(ScanChan)
         End If
         ' Reached only after a channel was opened, so a failed load leaves the state at
         ' Song_NotLoaded.
@@ -206,6 +207,8 @@ Public Class BassAudioStream
         B = New System.Drawing.Bitmap(Width, Height)
         g = System.Drawing.Graphics.FromImage(B)
 
+        Dim PenBottom As New Pen(Color.FromArgb(0, 100, 150))
+        Dim PenTop As New Pen(Color.FromArgb(0, 150, 200))
         Dim iEnd As Long = AudioBufferLen - 1
         Dim iStep As Integer = Int(AudioBufferLen / 4000)
         If iStep < 1 Then iStep = 1
@@ -215,9 +218,12 @@ Public Class BassAudioStream
             Dim Pix As Single = (Height / 2 / 255) * Level
             Dim x As Single = Width / iEnd * i
             Dim y As Single = Height / 2
-            g.DrawLine(New Pen(Color.FromArgb(0, 100, 150)), x, y, x, y + Pix)
-            g.DrawLine(New Pen(Color.FromArgb(0, 150, 200)), x, y, x, y - Pix)
+            g.DrawLine(PenBottom, x, y, x, y + Pix)
+            g.DrawLine(PenTop, x, y, x, y - Pix)
         Next
+        PenBottom.Dispose()
+        PenTop.Dispose()
+        g.Dispose()
 
         Return B
     End Function
@@ -237,6 +243,8 @@ Public Class BassAudioStream
         B = New System.Drawing.Bitmap(Width, Height, Imaging.PixelFormat.Format24bppRgb)
         g = System.Drawing.Graphics.FromImage(B)
 
+        Dim PenBottom As New Pen(Color.FromArgb(0, 190, 200))
+        Dim PenTop As New Pen(Color.FromArgb(0, 150, 200))
         Dim iEnd As Long = AudioBufferLen - 1
         Dim iStep As Integer = Int(AudioBufferLen / Width)
         If iStep < 1 Then iStep = 1
@@ -244,13 +252,16 @@ Public Class BassAudioStream
         For i As Long = 0 To (iEnd - 1) Step iStep
             Dim LevelLeft As Byte = (BufferLeft(i))
             Dim LevelRight As Byte = (BufferRight(i))
-            Dim Level As Byte = LevelLeft And LevelRight
+            Dim Level As Byte = Math.Max(LevelLeft, LevelRight)
             Dim Pix As Single = (Height / 2 / 255) * Level
             Dim x As Single = Width / iEnd * i
             Dim y As Single = Height / 2
-            g.DrawLine(New Pen(Color.FromArgb(0, 190, 200)), x, y, x, y + Pix)
-            g.DrawLine(New Pen(Color.FromArgb(0, 150, 200)), x, y, x, y - Pix)
+            g.DrawLine(PenBottom, x, y, x, y + Pix)
+            g.DrawLine(PenTop, x, y, x, y - Pix)
         Next
+        PenBottom.Dispose()
+        PenTop.Dispose()
+        g.Dispose()
 
         Return B
     End Function
@@ -264,6 +275,8 @@ Public Class BassAudioStream
 
 
         Dim PixelRange As Single = g.ClipBounds.Width / Duration
+        Dim BrushTop As New SolidBrush(ColorTop)
+        Dim BrushBottom As New SolidBrush(ColorBottom)
         g.DrawLine(New Pen(ColorTop), 0, g.ClipBounds.Height / 2, g.ClipBounds.Width, g.ClipBounds.Height / 2)
 
         Dim TimeLeftCielef As Double = TimeLeft - StartTime
@@ -278,14 +291,16 @@ Public Class BassAudioStream
             If i <= WaveBufferL.Length - 1 And i >= 0 Then
                 Dim LevelLeft As Byte = (WaveBufferL(i))
                 Dim LevelRight As Byte = (WaveBufferR(i))
-                Dim Level As Byte = LevelLeft And LevelRight
+                Dim Level As Byte = Math.Max(LevelLeft, LevelRight)
                 Dim Pix As Single = (g.ClipBounds.Height / 2 / 255) * Level
                 Dim y As Single = g.ClipBounds.Height / 2
-                g.FillRectangle(New SolidBrush(ColorTop), x, y, PixelRange, Pix)
-                g.FillRectangle(New SolidBrush(ColorBottom), x, y - Pix, PixelRange, Pix)
+                g.FillRectangle(BrushTop, x, y, PixelRange, Pix)
+                g.FillRectangle(BrushBottom, x, y - Pix, PixelRange, Pix)
             End If
 
         Next
+        BrushTop.Dispose()
+        BrushBottom.Dispose()
     End Sub
     ''' <summary>
     ''' Seconds to pixels. For example, a 10 s window on 500 px places T = 2 at x = 100.
