@@ -6,7 +6,7 @@ Public Class DMXAddress
     Private _IsValid As Boolean = False
 
     Public Sub New(ByVal DMXLine As Integer, ByVal DMXChannel As Integer)
-        If DMXLine < 0 Or DMXLine > 128 Then
+        If DMXLine < 0 Or DMXLine > 127 Then
             _IsValid = False
         ElseIf DMXChannel < 1 Or DMXChannel > 512 Then
             _IsValid = False
