@@ -140,9 +140,9 @@ Public Class ExcelIO
 
     Private Shared Function ImportExcelTable(ByVal Filename As String, ByVal TabellenName As String) As DataTable
 
+        Dim AdoConnection As OleDbConnection = Nothing
         Try
             Dim ConnectionString, ConnectText, v_DateiPfad As String
-            Dim AdoConnection As OleDbConnection
             Dim AdoCommand As OleDbCommand
             Dim AdoDaten As OleDbDataAdapter
             v_DateiPfad = Filename
@@ -165,6 +165,7 @@ Public Class ExcelIO
             AdoDaten = Nothing
             Return Neu
         Catch ex As System.Exception
+            If AdoConnection IsNot Nothing Then AdoConnection.Close()
             MsgBox(ex.Message)
             Return Nothing
         End Try
@@ -284,7 +285,7 @@ Public Class ExcelIO
             End If
             ExportExcelTable(Tabelle, File)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -335,7 +336,7 @@ Public Class ExcelIO
             End If
             ExportExcelTable(Tabelle, File)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
@@ -376,7 +377,7 @@ Public Class ExcelIO
 
             ExportExcelTable(Tabelle, File)
         Catch ex As Exception
-
+            MsgBox(ex.Message)
         End Try
 
     End Sub
