@@ -241,7 +241,7 @@ Public MustInherit Class RDMTools
                 Dim k() As Byte = ReceiveBytes.ToArray
 
                 ' The range is split in two at its midpoint. For 00.00.00.00.00.00 to
-                ' FF.FF.FF.FF.FF.FF the midpoint is 7F.FF.FF.FF.FF.FF, and both halves include it.
+                ' FF.FF.FF.FF.FF.FF the first half ends at 7F.FF.FF.FF.FF.FF and the second starts after it.
                 If StatusResult = -30 Then
 
                     RaiseEvent RDM_CHECKRANGE(_DMXLine, RDMTools.UID_To_Long(SearchArea.Item(0).LowerUID), RDMTools.UID_To_Long(SearchArea.Item(0).UpperUID), StatusResult)
@@ -255,13 +255,12 @@ Public MustInherit Class RDMTools
 
                     Dim LO1 As String = SA.LowerUID
                     Dim HI1 As String = RDMTools.Long_To_UID(RMidle)
-                    Dim LO2 As String = RDMTools.Long_To_UID(RMidle + 0)
+                    Dim LO2 As String = RDMTools.Long_To_UID(RMidle + 1)
                     Dim HI2 As String = RDMTools.Long_To_UID(HiLong)
                     SearchArea.RemoveAt(0)
 
-                    ' A half whose upper UID is not above its lower UID is dropped.
-                    If RDMTools.UID_To_Long(HI1) > RDMTools.UID_To_Long(LO1) Then SearchArea.Add(New tpSearchArea(LO1, HI1))
-                    If RDMTools.UID_To_Long(HI2) > RDMTools.UID_To_Long(LO2) Then SearchArea.Add(New tpSearchArea(LO2, HI2))
+                    ' A range of one UID is not split again; a wider range gives two halves that are not empty.
+                    If HiLong > LoLong Then SearchArea.Add(New tpSearchArea(LO1, HI1)) : SearchArea.Add(New tpSearchArea(LO2, HI2))
 
                 ElseIf StatusResult > 0 Then
                     RaiseEvent RDM_CHECKRANGE(_DMXLine, RDMTools.UID_To_Long(SearchArea.Item(0).LowerUID), RDMTools.UID_To_Long(SearchArea.Item(0).UpperUID), 1)
@@ -310,7 +309,7 @@ Public MustInherit Class RDMTools
         Dim StatusResult As Integer
         _DMXLine = DMXLine
         Dim ReceiveBytes As New List(Of Byte)
-        ReceiveBytes = SendAndReceive(Helper.Command(ControllerUniqueID, UID, 0, RDMDefines.RDM_COMMAND.DISCOVERY_COMMAND, RDMDefines.PARAMETER_ID.DISC_MUTE, Nothing), StatusResult)
+        ReceiveBytes = SendAndReceive(Helper.Command(ControllerUID, UID, 0, RDMDefines.RDM_COMMAND.DISCOVERY_COMMAND, RDMDefines.PARAMETER_ID.DISC_MUTE, Nothing), StatusResult)
         If Not ReceiveBytes Is Nothing And StatusResult >= 0 Then
             ' Only a reply of exactly 27 bytes counts as muted.
             If ReceiveBytes.Count = 27 Then Return True
@@ -324,7 +323,7 @@ Public MustInherit Class RDMTools
         Dim StatusResult As Integer
         _DMXLine = DMXLine
         Dim ReceiveBytes As New List(Of Byte)
-        ReceiveBytes = SendAndReceive(Helper.Command(ControllerUniqueID, UID, 0, RDMDefines.RDM_COMMAND.GET_COMMAND, RDMDefines.PARAMETER_ID.DMX_START_ADDRESS, Nothing), StatusResult)
+        ReceiveBytes = SendAndReceive(Helper.Command(ControllerUID, UID, 0, RDMDefines.RDM_COMMAND.GET_COMMAND, RDMDefines.PARAMETER_ID.DMX_START_ADDRESS, Nothing), StatusResult)
         If Not ReceiveBytes Is Nothing And StatusResult >= 0 Then
             If ReceiveBytes.Count = 27 Then
 
