@@ -111,13 +111,12 @@ Partial Public Class FileIO
         End If
 
         ' CueLists is rebuilt from the blocks of TT_CueList tracks, so only cue lists held by such
-        ' a block are saved. A cue list held by two blocks is added, and written, once for each
-        ' block.
+        ' a block are saved. A cue list held by two blocks is added, and written, only once.
         vData.CueLists.Clear()
         For Each trk As TTrack In vData.Tracks
             If trk.TrackType = TTrackTypes.TT_CueList Then
                 For Each blk In trk.Blocks
-                    If blk.CueList IsNot Nothing Then
+                    If blk.CueList IsNot Nothing AndAlso Not vData.CueLists.Contains(blk.CueList) Then
                         vData.CueLists.Add(blk.CueList)
                     End If
                 Next
