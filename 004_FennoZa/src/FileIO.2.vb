@@ -213,11 +213,12 @@ Partial Public Class FileIO
                 SceneToXml(SceneNode, F)
             Next
         End If
-        ' If saving the XML fails, the cabinet is still built, just without aggregat.agg.
+        ' If saving the XML fails, no cabinet is built and Nothing is returned.
         Try
             doc.AppendChild(Root)
             doc.Save(Path.Combine(MyTempPath.FullName, "aggregat.agg"))
         Catch ex As Exception
+            Return Nothing
         Finally
             doc = Nothing
         End Try
