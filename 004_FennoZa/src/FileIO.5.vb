@@ -95,8 +95,9 @@ Partial Public Class FileIO
         ' PatchObjectList for functions to relink.
         If Not Objects Is Nothing Then
             For Each Item As XmlNode In Objects
+                NewObject = Nothing
                 NewObject = ObjectFromXML(Item, 0)
-                ProjectFromXml.PatchObjectList.Add(NewObject)
+                If Not NewObject Is Nothing Then ProjectFromXml.PatchObjectList.Add(NewObject)
             Next
         End If
 
