@@ -53,21 +53,27 @@ Partial Public Class FileIO
         ' The GUID is read for every file, library or not.
         xmlio.GetAttribute(n, "PreeProfileGUID", vData.PreProfile.GUID)
         If FileInLibrary = True Then
-            xmlio.GetAttribute(n, "PreeProfileValue", vData.PreProfile.GetXMLString)
+            Dim value As String = vData.PreProfile.GetXMLString
+            xmlio.GetAttribute(n, "PreeProfileValue", value)
+            vData.PreProfile.CreateFromXMLString(value)
         End If
         If FileInLibrary = True Then
             xmlio.GetAttribute(n, "PostProfileName", vData.PostProfile.Name)
         End If
         xmlio.GetAttribute(n, "PostProfileGUID", vData.PostProfile.GUID)
         If FileInLibrary = True Then
-            xmlio.GetAttribute(n, "PostProfileValue", vData.PostProfile.GetXMLString)
+            Dim value As String = vData.PostProfile.GetXMLString
+            xmlio.GetAttribute(n, "PostProfileValue", value)
+            vData.PostProfile.CreateFromXMLString(value)
         End If
         If FileInLibrary = True Then
             xmlio.GetAttribute(n, "SimuProfileName", vData.SimulationProfile.Name)
         End If
         xmlio.GetAttribute(n, "SimuProfileGUID", vData.SimulationProfile.GUID)
         If FileInLibrary = True Then
-            xmlio.GetAttribute(n, "SimuProfileValue", vData.SimulationProfile.GetXMLString)
+            Dim value As String = vData.SimulationProfile.GetXMLString
+            xmlio.GetAttribute(n, "SimuProfileValue", value)
+            vData.SimulationProfile.CreateFromXMLString(value)
         End If
         Dim d As XmlNode
         ' If there is no presetitems node, Presets is left untouched. Every child node is read as
