@@ -217,12 +217,20 @@ Partial Public Class FileIO
         Return Nothing
     End Function
 
+    <DllImport("gdi32.dll")>
+    Private Shared Function DeleteObject(ByVal hObject As IntPtr) As Boolean
+    End Function
+
     Public Shared Function LoadImage(ByVal File As String) As Image
         Try
             Dim bmp As Bitmap = Image.FromFile(File)
             ' Copying through an HBITMAP gives an image that does not depend on the source file,
             ' which Image.FromFile keeps open. Any load failure returns Nothing.
-            Dim img As Image = Image.FromHbitmap(bmp.GetHbitmap())
+            Dim hBmp As IntPtr = bmp.GetHbitmap()
+            Dim img As Image = Image.FromHbitmap(hBmp)
+            ' Mono maps gdi32 to libgdiplus, which has no DeleteObject.
+            If Environment.OSVersion.Platform = PlatformID.Win32NT Then DeleteObject(hBmp)
+            bmp.Dispose()
             bmp = Nothing
             Return img
         Catch ex As Exception
@@ -406,6 +414,7 @@ Partial Public Class FileIO
 
     Public Shared Function ImportModule(ByVal File As IO.FileInfo, ByVal ProjectPath As DirectoryInfo) As List(Of TFixture)
         Dim DirectoryOfExportedFixture As DirectoryInfo = FileIO.ExtractPath(File, False, False)
+        If Not IO.Directory.Exists(DirectoryOfExportedFixture.FullName) Then Return Nothing
         Dim XMLAggregatFile As New IO.FileInfo(Path.Combine(DirectoryOfExportedFixture.FullName, "aggregat.agg"))
         ' Also unpacks every .snf archive found inside the module.
         For Each f As IO.FileInfo In DirectoryOfExportedFixture.GetFiles("*.snf")
@@ -447,7 +456,6 @@ Partial Public Class FileIO
                     ' fd below throws and the whole import returns Nothing.
                     Dim fd As TFixture = ImportFixture(CabinetFile)
                     Check16BitChannels(f)
-                    SetFunctionNames(f)
                     f.FixtureImage = fd.FixtureImage
                     f.TempPreviewImage = fd.TempPreviewImage
                     f.TempThumbImage = fd.TempThumbImage
@@ -536,6 +544,7 @@ Partial Public Class FileIO
     Public Shared Function ImportAggregat(ByVal File As IO.FileInfo, ByVal ProjectPath As DirectoryInfo, ByRef retFixtures As List(Of TFixture), ByRef retPattern As List(Of TScene)) As Boolean
 
         Dim DirectoryOfExportedFixture As DirectoryInfo = FileIO.ExtractPath(File, False, False)
+        If Not IO.Directory.Exists(DirectoryOfExportedFixture.FullName) Then Return False
         Dim XMLAggregatFile As New IO.FileInfo(Path.Combine(DirectoryOfExportedFixture.FullName, "aggregat.agg"))
 
         For Each f As IO.FileInfo In DirectoryOfExportedFixture.GetFiles("*.snf")
