@@ -62,6 +62,7 @@ Namespace LivePanel
                 Try
                     If Value <> _ImageName_Checked Then
                         _ImageName_Checked = Value
+                        imgChecked = Nothing
 
                         Dim IFI As New IO.FileInfo(_ImageName_Checked)
                         _ImageName_Checked = IFI.Name
@@ -99,6 +100,7 @@ Namespace LivePanel
                 Try
                     If Value <> _ImageName_NotChecked Then
                         _ImageName_NotChecked = Value
+                        imgUncheck = Nothing
 
                         Dim IFI As New IO.FileInfo(_ImageName_NotChecked)
                         _ImageName_NotChecked = IFI.Name
@@ -291,6 +293,7 @@ Namespace LivePanel
                 End If
 
                 g.FillRectangle(LinGradientBrush, l, t, w, h)
+                LinGradientBrush.Dispose()
 
                 ' The Single values become whole pixels here, so the clip can be off by one pixel
                 ' from the filled area.
@@ -299,10 +302,13 @@ Namespace LivePanel
                 Dim CompoundOffsetX As Single = 0.0F
                 Dim TextSize As SizeF = g.MeasureString(Me.Text, Me.Font)
                 Dim PinselText As New SolidBrush(Me.ForeColor_Unchecked)
-                If Me._Checked Then PinselText = New SolidBrush(Me.ForeColor_Checked)
+                If Me._Checked Then PinselText.Color = Me.ForeColor_Checked
                 g.DrawString(Me.Text, Me.Font, PinselText, l + w / 2 - TextSize.Width / 2, t + h / 2 - TextSize.Height / 2)
+                PinselText.Dispose()
 
-                g.DrawRectangle(New Pen(Color.FromArgb(50, 50, 50)), l, t, w, h)
+                Using FramePen As New Pen(Color.FromArgb(50, 50, 50))
+                    g.DrawRectangle(FramePen, l, t, w, h)
+                End Using
 
                 Dim LightPath As New GraphicsPath
                 ' The ellipse is twice the button width and centred above and left of it. Inside
@@ -315,6 +321,8 @@ Namespace LivePanel
                 LightGradientBrush.SurroundColors = cls
                 LightGradientBrush.CenterPoint = New Point(l - w / 1.1F, t - h / 2)
                 g.FillEllipse(LightGradientBrush, l - w / 1.1F, t - h / 2, w * 2, h)
+                LightGradientBrush.Dispose()
+                LightPath.Dispose()
                 g.ResetClip()
             Else
                 If (Not Me.Checked) And Not (Me.imgUncheck Is Nothing) Then
@@ -370,7 +378,10 @@ Namespace LivePanel
             Dim X As Single = l + w / 2.0F - TextSize.Width / 2.0F 'Gemeinsame Zentriermaßnahme
             Dim Y As Single = t + h / 2.0F - TextSize.Height / 2.0F
 
-            g.DrawString(TempLabelText, LabelFont, New SolidBrush(Me.ForeColor_Unchecked), X, Y)
+            Using TextBrush As New SolidBrush(Me.ForeColor_Unchecked)
+                g.DrawString(TempLabelText, LabelFont, TextBrush, X, Y)
+            End Using
+            LabelFont.Dispose()
         End Sub
 
         Private Sub PaintAsLED(ByVal g As Graphics)
@@ -408,6 +419,8 @@ Namespace LivePanel
 
             'TopLight
             g.SetClip(LightPath)
+            LightGradientBrush.Dispose()
+            LightPath.Dispose()
 
             LightPath = New GraphicsPath
             LightPath.AddEllipse(l - w / 1.1F, t - h / 2, w * 2, h)
@@ -417,6 +430,8 @@ Namespace LivePanel
             LightGradientBrush.SurroundColors = cls
             LightGradientBrush.CenterPoint = New Point(l - w / 1.1F, t - h / 2)
             g.FillEllipse(LightGradientBrush, l - w / 1.1F, t - h / 2, w * 2, h)
+            LightGradientBrush.Dispose()
+            LightPath.Dispose()
 
             g.ResetClip()
 
@@ -431,9 +446,12 @@ Namespace LivePanel
                     Dim Str As String = Format(Wert, "0.00") & " " & Me.Prefix
                     Dim TextFont As New Font(Me.Font.FontFamily, Me.Font.Size, Me.Font.Style)
                     Dim TextSize As System.Drawing.SizeF = g.MeasureString(Str, TextFont)
+                    TextFont.Dispose()
                     Dim X As Single = l + w / 2.0F - TextSize.Width / 2.0F 'Gemeinsame Zentriermaßnahme
                     Dim Y As Single = t + h / 2.0F - TextSize.Height / 2.0F
-                    g.DrawString(Str, Me.Font, New SolidBrush(Me.ForeColor_Checked), X, Y)
+                    Using TextBrush As New SolidBrush(Me.ForeColor_Checked)
+                        g.DrawString(Str, Me.Font, TextBrush, X, Y)
+                    End Using
                 End If
             End If
         End Sub
@@ -480,6 +498,8 @@ Namespace LivePanel
             g.FillRectangle(LinGradientBrush, GaugeRect)
 
             g.FillRectangle(LinGradientBrushChecked, GaugeCheckedRect)
+            LinGradientBrush.Dispose()
+            LinGradientBrushChecked.Dispose()
 
             If Me.ShowValue Then
                 Dim DMX_Delta As Integer = Me.DMX_Max - Me.DMX_Min
@@ -490,7 +510,9 @@ Namespace LivePanel
                     Dim Str As String = Format(Wert, "0.00") & " " & Me.Prefix
                     ' The value is written at the right end of the filled part, so it moves along
                     ' with the level.
-                    g.DrawString(Str, Me.Font, New SolidBrush(Me.ForeColor_Checked), l + MaxW, t)
+                    Using TextBrush As New SolidBrush(Me.ForeColor_Checked)
+                        g.DrawString(Str, Me.Font, TextBrush, l + MaxW, t)
+                    End Using
                 End If
             End If
 
@@ -505,6 +527,8 @@ Namespace LivePanel
             LightGradientBrush.SurroundColors = cls
             LightGradientBrush.CenterPoint = New Point(l - w / 1.1F, t - h / 2)
             g.FillEllipse(LightGradientBrush, l - w / 1.1F, t - h / 2, w * 2, h)
+            LightGradientBrush.Dispose()
+            LightPath.Dispose()
 
 
             g.ResetClip()
@@ -519,6 +543,9 @@ Namespace LivePanel
             t = CMYToPY(Me.Top)
             w = CMXtoPX(Me.Width)
             h = CMYToPY(Me.Height)
+
+            If Me.DMX_Value < Me.DMX_Min Then Me.DMX_Value = Me.DMX_Min
+            If Me.DMX_Value > Me.DMX_Max Then Me.DMX_Value = Me.DMX_Max
 
             ' Filled height in pixels. With h = 100 px, range 0..255 and value 128 it is about
             ' 50.2 px.
@@ -542,6 +569,8 @@ Namespace LivePanel
             g.FillRectangle(LinGradientBrush, GaugeRect)
 
             g.FillRectangle(LinGradientBrushChecked, GaugeCheckedRect)
+            LinGradientBrush.Dispose()
+            LinGradientBrushChecked.Dispose()
 
             If Me.ShowValue Then
                 Dim DMX_Delta As Integer = Me.DMX_Max - Me.DMX_Min
@@ -552,7 +581,9 @@ Namespace LivePanel
                     Dim Str As String = Format(Wert, "0.00") & " " & Me.Prefix
                     Dim TextSize As SizeF = g.MeasureString(Str, Me.Font)
                     ' The text is centred horizontally and its top sits on the top of the fill.
-                    g.DrawString(Str, Me.Font, New SolidBrush(Me.ForeColor_Checked), l + w / 2 - TextSize.Width / 2, t + h - MaxH)
+                    Using TextBrush As New SolidBrush(Me.ForeColor_Checked)
+                        g.DrawString(Str, Me.Font, TextBrush, l + w / 2 - TextSize.Width / 2, t + h - MaxH)
+                    End Using
                 End If
             End If
 
@@ -567,6 +598,8 @@ Namespace LivePanel
             LightGradientBrush.SurroundColors = cls
             LightGradientBrush.CenterPoint = New Point(l - w / 1.1F, t - h / 2)
             g.FillEllipse(LightGradientBrush, l - w / 1.1F, t - h / 2, w * 2, h)
+            LightGradientBrush.Dispose()
+            LightPath.Dispose()
 
 
             g.ResetClip()
@@ -583,10 +616,11 @@ Namespace LivePanel
             For Each pF As PointF In Me.InteractiveAreaPointList
                 ScreenCoordinatesPointF.Add(New PointF(CMXtoPX(pF.X), CMYToPY(pF.Y)))
             Next
-            g.DrawLines(Pens.Yellow, ScreenCoordinatesPointF.ToArray)
-            ' Closes the outline from the last point back to the first. An empty point list throws
-            ' here.
-            g.DrawLine(Pens.Yellow, ScreenCoordinatesPointF.Item(ScreenCoordinatesPointF.Count - 1), ScreenCoordinatesPointF.Item(0))
+            If ScreenCoordinatesPointF.Count >= 2 Then
+                g.DrawLines(Pens.Yellow, ScreenCoordinatesPointF.ToArray)
+                ' Closes the outline from the last point back to the first.
+                g.DrawLine(Pens.Yellow, ScreenCoordinatesPointF.Item(ScreenCoordinatesPointF.Count - 1), ScreenCoordinatesPointF.Item(0))
+            End If
 
             For Each PD As PointF In ScreenCoordinatesPointF
                 ' Each corner gets a green handle 12 px across, centred on the point.
