@@ -305,11 +305,11 @@ Public Class RDMDefines
         PREFIX_ATTO = &H8
         PREFIX_ZEPTO = &H9
         ''' <summary>
-        ''' These values are stored as written. The step from &amp;H9 to &amp;H10 means this list
+        ''' These values are stored as written. The step from &amp;HA to &amp;H11 means this list
         ''' does not count up in steps of one, so a prefix cannot be found by adding an offset to
         ''' PREFIX_NONE.
         ''' </summary>
-        PREFIX_YOCTO = &H10
+        PREFIX_YOCTO = &HA
         PREFIX_DECA = &H11
         PREFIX_HECTO = &H12
         PREFIX_KILO = &H13
@@ -319,7 +319,7 @@ Public Class RDMDefines
         PREFIX_PETA = &H17
         PREFIX_EXA = &H18
         PREFIX_ZETTA = &H19
-        PREFIX_YOTTA = &H20
+        PREFIX_YOTTA = &H1A
     End Enum
 
     Public Enum SENSOR_UNIT_DEFINES
@@ -388,7 +388,7 @@ Public Class RDMDefines
         SENS_ITEMS = 30
         SENS_HUMIDITY = 31
         SENS_COUNTER_16BIT = 32
-        SENS_OTHER = 33
+        SENS_OTHER = &H7F
     End Enum
 
     ''' <summary>
