@@ -244,8 +244,8 @@ Public Class RDMDevice
             D.AddRange({iLow, iHigh})
         ElseIf ParameterInfo.DataType = RDMDefines.DATA_TYPE_DEFINES.DS_SIGNED_DWORD Or ParameterInfo.DataType = RDMDefines.DATA_TYPE_DEFINES.DS_UNSIGNED_DWORD Then
             Dim iVal As Long = Val(Value)
-            Dim B() As Byte = BitConverter.GetBytes(iVal)
-            D.AddRange(B)
+            ' Double words go out as four bytes, high byte first.
+            D.AddRange({CByte((iVal >> 24) And 255), CByte((iVal >> 16) And 255), CByte((iVal >> 8) And 255), CByte(iVal And 255)})
         Else
             For I As Integer = 1 To Value.Length
                 Dim Buchst As String = Mid(Value, I, 1)
@@ -360,7 +360,7 @@ Fehler:
         If Type = RDMDefines.DATA_TYPE_DEFINES.DS_SIGNED_WORD Then
             Dim iRet As Long = b2 * 256 + b1
             ' Large values wrap to negative: 65535 becomes -1 and 40000 becomes -25536.
-            If iRet > 32768 Then iRet = (65535 - (iRet)) * (-1) - 1
+            If iRet >= 32768 Then iRet = (65535 - (iRet)) * (-1) - 1
             Return iRet
         ElseIf Type = RDMDefines.DATA_TYPE_DEFINES.DS_SIGNED_DWORD Then
             Dim maxDWord As Int64 = 4294967295
@@ -441,7 +441,7 @@ Fehler:
                                 x.Description = ""
                                 ' At most 32 description characters are read.
                                 For I As Integer = 0 To 31
-                                    If 44 + I < .Count - 1 Then x.Description &= Chr(.Item(44 + I))
+                                    If I < len - 20 AndAlso 44 + I < .Count Then x.Description &= Chr(.Item(44 + I))
                                 Next
                                 ' Assigning by index stores the updated x in the list.
                                 _ParList(ID) = x
