@@ -210,17 +210,15 @@ Public Class SMPTE
 
                     If NowTime <> oldTxTIme Then
                         SongPosIsRunning = True
-                        IsRunning = True
                     Else
                         SongPosIsRunning = False
-                        IsRunning = False
                     End If
                     oldTxTIme = NowTime
                 End If
 
                 ' While the position stands still, the frame is rewritten on every pass. While it
                 ' runs, nothing is written here and only the drift check below corrects the frame.
-                If IsRunning = False Then
+                If SongPosIsRunning = False Then
                     tc = New TimeCode(NowTime, 25)
 
                     ' A negative Hour is treated as no valid timecode. The check also keeps
@@ -270,8 +268,7 @@ Public Class SMPTE
 
     Public Shared Sub StartThread()
 
-        ' IsRunning is set by DoThread itself. In generate mode it also drops to False while the
-        ' position stands still.
+        ' IsRunning is set by DoThread itself and stays True while the loop runs.
         If IsRunning Then Exit Sub
 
         EndingThread = False
@@ -299,10 +296,13 @@ Public Class SMPTE
         For n As Integer = 0 To 10
             hwnd = 0
 
-            If open(CUShort(n), hwnd) AndAlso (is_usb2smpte(hwnd) = True) Then
-                USBPortID = n
+            If open(CUShort(n), hwnd) Then
+                If is_usb2smpte(hwnd) = True Then
+                    USBPortID = n
+                    close(hwnd)
+                    Return True
+                End If
                 close(hwnd)
-                Return True
             End If
 
         Next
@@ -489,9 +489,14 @@ Public Class SMPTE
 
             Dim frame(9) As Byte
             Dim SmpteStatus As SmpteCfg
-            smpte_get(hwnd, frame(0), SmpteStatus)
+            Dim GetOk As Boolean = smpte_get(hwnd, frame(0), SmpteStatus)
 
             close(hwnd)
+
+            If Not GetOk Then
+                GetFrame = False
+                Exit Function
+            End If
 
             RecDuration = 25
 
