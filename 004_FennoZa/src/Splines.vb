@@ -141,8 +141,8 @@ Public Class Splines
 
     Private Shared Sub CreateSplineKurve()
         On Error Resume Next
-        ' A single support point yields no curve, and Pc is left as it was.
-        If NPI = 0 Then Exit Sub
+        ' A single support point yields a curve holding just that point.
+        If NPI = 0 Then ReDim Pc(0) : Pc(0) = pi(0) : Exit Sub
         ' Every segment gets exactly mZwischenPunkt steps.
         NPC = NPI * mZwischenPunkt
         ReDim Pc(NPC)
