@@ -65,6 +65,8 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
 
             Return True
         Catch ex As Exception
+            If NetClient IsNot Nothing Then NetClient.Close()
+            NetClient = Nothing
             Return False
         End Try
     End Function
@@ -86,7 +88,11 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
                 receiveBytes = NetClient.Receive(fromRemoteEP)
                 If fromRemoteEP.Address.ToString = _BindingOnLocalIP.ToString Then
                 Else
-                    Call UDPArtNet_DataReceives(receiveBytes, fromRemoteEP.Address)
+                    Try
+                        Call UDPArtNet_DataReceives(receiveBytes, fromRemoteEP.Address)
+                    Catch exPacket As Exception
+                        Console.WriteLine("ArtNet Packet Error")
+                    End Try
                 End If
                 Thread.Sleep(1)
             End While
@@ -98,12 +104,12 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
     End Sub
 
     Sub SendUniverse(ByVal EndPointIPs As List(Of System.Net.IPAddress), ByVal Universe As Byte)
-        Static LastSecond As Integer
+        Static LastSecond(255) As Integer
         If _IsOpen = False Then Exit Sub
         Dim arTNodeHDR As Byte()
         Dim DataReadyForSend As Boolean = False
-        If Now.Second <> LastSecond Then
-            LastSecond = Now.Second
+        If Now.Second <> LastSecond(Universe) Then
+            LastSecond(Universe) = Now.Second
             DataReadyForSend = True
         End If
 
@@ -170,7 +176,7 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
 
     Private Sub InitNew()
         Dim i As Integer
-        For i = 0 To 254
+        For i = 0 To 255
             Dim t(511) As Byte
             Me.DMXMatrix.Add(t)
         Next
@@ -620,7 +626,7 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
         Dim PathCount As Integer = Int((RDMUIDList.Count - 1) / 200) + 1
 
         bb.Add(0) 'Path
-        bb.Add(0) 'Path
+        bb.Add(UserDefinedCountLo) 'Path
 
         For i As Integer = 0 To RDMUIDList.Count - 1
             Dim UID As String = RDMUIDList(i)
@@ -690,7 +696,7 @@ System.Net.NetworkInformation.NetworkInterface.GetAllNetworkInterfaces
         Dim Universe As Byte = Data(23)
         Dim LenOf As Integer = Data.Length - 23
 
-        Dim ByteToSend(LenOf) As Byte
+        Dim ByteToSend(LenOf - 2) As Byte
         Array.Copy(Data, 24, ByteToSend, 0, LenOf - 1)
 
         Dim x As New List(Of Byte)
