@@ -341,11 +341,10 @@ Laber1:
                                         Kanal_vor_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_vor_Post)
                                         Kanal_nach_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_nach_Post)
                                     Else
-                                        ' SelectionIndex lives across all fixtures and only
-                                        ' selected fixtures update it. An unselected fixture is
-                                        ' therefore compared using the index of the last selected
-                                        ' fixture processed before it, or 0 if there is none.
-                                        If F.Selected Then SelectionIndex = F.SelectionIndex
+                                        ' SelectionIndex is set for every fixture: its own index
+                                        ' when selected and 0 otherwise, so an unselected fixture
+                                        ' is compared using 0.
+                                        If F.Selected Then SelectionIndex = F.SelectionIndex Else SelectionIndex = 0
                                         If PRJ.States.HighLightedIndex = SelectionIndex Then
                                             Kanal_vor_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_vor_Post)
                                             Kanal_nach_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_nach_Post)
@@ -695,7 +694,7 @@ Laber1:
                                     Kanal_vor_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_vor_Post)
                                     Kanal_nach_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_nach_Post)
                                 Else
-                                    If F.Selected Then SelectionIndex = F.SelectionIndex
+                                    If F.Selected Then SelectionIndex = F.SelectionIndex Else SelectionIndex = 0
                                     If PRJ.States.HighLightedIndex = SelectionIndex Then
                                         Kanal_vor_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_vor_Post)
                                         Kanal_nach_Post = PARENT.CheckHighLight(PRJ, ChannelList, FadeMath, FU, Kanal_nach_Post)
