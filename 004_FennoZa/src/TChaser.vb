@@ -80,7 +80,8 @@ Public Class TChaser
         ' Zero-width segments are skipped, since a gradient brush needs two distinct points.
         If Von <> Bis Then
           Dim BP As New LinearGradientBrush(New PointF(Von, 0), New PointF(Bis, 0), Color1, Color2)
-          GardientGraph.FillRectangle(BP, Von, 0, Bis, 10)
+          GardientGraph.FillRectangle(BP, Von, 0, Bis - Von, 10)
+          BP.Dispose()
         End If
       Next
       ' The thumbnail is a new image, so it stays valid after Bmp is disposed below.
@@ -89,6 +90,7 @@ Public Class TChaser
       mGardienImage = Nothing
     End If
 
+    GardientGraph.Dispose()
     If Bmp IsNot Nothing Then
       Bmp.Dispose()
       Bmp = Nothing
@@ -312,6 +314,8 @@ Public Class TChaser
 
 
 
+        ActAnforderung.tmpIsOutFade = item.tmpIsOutFade
+        ActAnforderung.ResetAfterFade = item.ResetAfterFade
         'Wenn Fade aus dann starttime auf now Setzen und winkel und die richtung von akt anforderung übernehmen
         If item.tmpIsOutFade = False Then
           ActAnforderung.StartTime = item.StartTime
@@ -759,7 +763,7 @@ Public Class TChaser
       End SyncLock
     End SyncLock
     ChaserHasChannels = False
-    _PathWayPoints.Clear()
+    _PathWayPoints = New List(Of PointF)
     _PathAllPoints.Clear()
     mGardienImage = Nothing
     mGardientColor = Nothing
@@ -800,6 +804,7 @@ Public Class TChaser
   Friend Function GetOutputLongValue(UID As Integer) As Integer
 
     If AktValue(UID) Is Nothing Then Return 0
+    If AktValue(UID).Effect IsNot Nothing Or AktValue(UID).tmpUsedWayPoint > 0 Then Return AktValue(UID).AfterFXValue
     Return AktValue(UID).AfterFXValue + CInt(AktValue(UID).ValueOffset)
   End Function
 
@@ -819,7 +824,9 @@ Public Class TChaser
       Return ToValue(UID)
     Else
       Dim fromList As New List(Of TSceneItem)
-      fromList.AddRange(Anforderung)
+      SyncLock Anforderung
+        fromList.AddRange(Anforderung)
+      End SyncLock
       For Each itm As TSceneItem In fromList
         If itm IsNot Nothing Then
           If itm.UID = UID Then Return itm
