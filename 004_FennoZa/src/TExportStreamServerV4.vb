@@ -37,16 +37,19 @@ Public Class TExportStreamServerV4
 
         ' File schreiben ab Ausgabe von SNStream
         Dim oWriter As New System.IO.FileStream(File.FullName, IO.FileMode.CreateNew)
+        Try
 
-        Dim lHead As New List(Of Byte)
-        lHead.AddRange(CreateHeader(mProject, StreamFileVersion, StreamFileSubVersion, File.Name, mSequence.SequenceLenght, lHasAudio, lAudioStartTime, lAudioFileName, lVolumen, mSequence.SMPTE_Offset))
-        oWriter.Write(lHead.ToArray, 0, lHead.Count)
+            Dim lHead As New List(Of Byte)
+            lHead.AddRange(CreateHeader(mProject, StreamFileVersion, StreamFileSubVersion, File.Name, mSequence.SequenceLenght, lHasAudio, lAudioStartTime, lAudioFileName, lVolumen, mSequence.SMPTE_Offset))
+            oWriter.Write(lHead.ToArray, 0, lHead.Count)
 
-        ' The 25 frames per second used here must match the fixed rate of 25 that CreateHeader and
-        ' the progress event use for their timecodes.
-        CreateStream(oWriter, mProject, mSequence, 25, mSequence.SequenceLenght)
+            ' The 25 frames per second used here must match the fixed rate of 25 that CreateHeader and
+            ' the progress event use for their timecodes.
+            CreateStream(oWriter, mProject, mSequence, 25, mSequence.SequenceLenght)
 
-        oWriter.Close()
+        Finally
+            oWriter.Close()
+        End Try
         oWriter = Nothing
 
         Dim success As Boolean
@@ -210,7 +213,7 @@ Public Class TExportStreamServerV4
         ' is reset after StopSequence.
         mSeq.PlaySequence(0, 0, tmpChanList, True)
 
-        Dim StreamArray(65536 - 1) As Byte
+        Dim StreamArray(65536) As Byte
         For frame As Long = 0 To FramesMax
             Dim LastT As Double = (frame / FramesPerSecond)
 
@@ -253,7 +256,7 @@ Public Class TExportStreamServerV4
                             ' Byte neu setzen
                             StreamArray(iBytePos) = lByte
                             ' put in Buffer
-                            Dim iPos As Short = iBytePos
+                            Dim iPos As Integer = iBytePos
                             Dim lDMX As New DMXAddress(iPos)
                             Dim [oF] As TFunction = mProject.ChannelList.PFunction(lDMX)
                             ' A changed value at an address with no function still updates
