@@ -75,6 +75,7 @@ Public Class TExportStreamWECS
         ' FileMode.CreateNew throws if the file exists, so the old file must be deleted first.
         If File.Exists Then File.Delete()
         fs = New FileStream(File.FullName, FileMode.CreateNew)
+        Try
 
         ' ***************************
         '   Write the File Header
@@ -95,7 +96,9 @@ Public Class TExportStreamWECS
         ' index.
         CreateStream(fs, mProject, mSequence, 25, mSequence.SequenceLenght)
 
-        fs.Close()
+        Finally
+            fs.Close()
+        End Try
         fs = Nothing
 
         ' Only the audio copy is guarded, so a failed copy gives False while the stream file stays
