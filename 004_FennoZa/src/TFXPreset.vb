@@ -65,8 +65,11 @@ Public Class TFXPreset
             Dim newY As Single = Height - H
             Dim newX As Single = i * w
 
-            g.FillRectangle(New SolidBrush(ForeColor), newX, newY, w, H)
+            Using br As New SolidBrush(ForeColor)
+                g.FillRectangle(br, newX, newY, w, H)
+            End Using
         Next
+        g.Dispose()
         Dim CB As System.Drawing.Image.GetThumbnailImageAbort = Nothing
         Dim cbIntPtr As IntPtr = Nothing
         ' GetThumbnailImage returns a new image, so the source bitmap can be disposed.
@@ -139,6 +142,7 @@ Public Class TFXPreset
             ' Drops the last four characters, e.g. "Wave.xml" gives "Wave".
             Name = Left([File].Name, Len([File].Name) - 4)
         Catch ex As Exception
+            Throw
 
         Finally
             d = Nothing
