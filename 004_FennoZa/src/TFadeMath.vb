@@ -55,13 +55,13 @@ Public Class TFadeMath
     ''' </summary>
     Private Function GetChaser(ByVal GUID As String) As TChaser
         Dim AktChaser As TChaser
-        For Each AktChaser In lstChaser
-            If AktChaser.GUID = GUID Then
-                Return AktChaser
-            End If
-        Next
-        AktChaser = New TChaser(GUID)
         SyncLock lstChaser
+            For Each AktChaser In lstChaser
+                If AktChaser.GUID = GUID Then
+                    Return AktChaser
+                End If
+            Next
+            AktChaser = New TChaser(GUID)
             lstChaser.Add(AktChaser)
         End SyncLock
         Return AktChaser
@@ -88,13 +88,13 @@ Public Class TFadeMath
     Public Sub DeleteChaser(ByVal GUID As String)
         Dim todelChaser As TChaser = Nothing
         Dim AktChaser As TChaser
+        SyncLock lstChaser
         For Each AktChaser In lstChaser
             If AktChaser.GUID = GUID Then
                 todelChaser = AktChaser
                 Exit For
             End If
         Next
-        SyncLock lstChaser
             If todelChaser IsNot Nothing Then
                 lstChaser.Remove(todelChaser)
             End If
@@ -343,10 +343,10 @@ Public Class TFadeMath
     ''' </summary>
     Public Sub RemoveNotUsedChaser()
         Dim toDel As New List(Of TChaser)
-        For Each cas As TChaser In lstChaser
-            If cas.IsInUsed = False And cas.WillInUsed = False Then toDel.Add(cas)
-        Next
         SyncLock lstChaser
+            For Each cas As TChaser In lstChaser
+                If cas.IsInUsed = False And cas.WillInUsed = False Then toDel.Add(cas)
+            Next
             For Each cas As TChaser In toDel
                 lstChaser.Remove(cas)
             Next
@@ -501,6 +501,7 @@ Public Class TFadeMath
                 ' per part and 10 ms between parts; TCP sends the payload unsplit.
                 Dim rps = vSplit(_Payload)
                 Dim uClientE02 As New UdpClient(AddressFamily.InterNetwork)
+                Try
                 uClientE02.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, 1)
                 For Each sT As String In rps
                     Dim sendText As String = sT
@@ -519,7 +520,9 @@ Public Class TFadeMath
 
                     Threading.Thread.Sleep(10)
                 Next
-                uClientE02.Close()
+                Finally
+                    uClientE02.Close()
+                End Try
                 uClientE02 = Nothing
             Else
                 Try
@@ -531,6 +534,7 @@ Public Class TFadeMath
                     If My.Computer.Network.Ping(S.IPAddress, 200) = True Then
 
                         Dim TcpC2 As New TcpClient(AddressFamily.InterNetwork)
+                        Try
                         TcpC2.Connect(_IPAddressTCP, _PortTCP)
                         Dim tcpct2 As NetworkStream = TcpC2.GetStream
 
@@ -547,7 +551,9 @@ Public Class TFadeMath
                         tcpct2.Write(te, 0, te.Length)
 
                         tcpct2.Close()
-                        TcpC2.Close()
+                        Finally
+                            TcpC2.Close()
+                        End Try
                         TcpC2 = Nothing
 
                     End If
@@ -604,6 +610,7 @@ Public Class TFadeMath
             If My.Computer.Ports.SerialPortNames.IndexOf(portName) > -1 Then
 
                 Dim _serialPort As SerialPort = My.Computer.Ports.OpenSerialPort(portName, s.Boudrate, s.ParityBits, s.StartBits, preStop)
+                Try
                 ' An EncodingType outside 0 to 4 keeps the port's default encoding.
                 If s.EncodingType = 0 Then _serialPort.Encoding = New System.Text.ASCIIEncoding
                 If s.EncodingType = 1 Then _serialPort.Encoding = New System.Text.UTF32Encoding
@@ -618,7 +625,9 @@ Public Class TFadeMath
                     rbt = rbt & Chr(10)
                 End If
                 _serialPort.Write(rbt)
-                _serialPort.Close()
+                Finally
+                    _serialPort.Close()
+                End Try
                 _serialPort = Nothing
 
             End If
