@@ -137,11 +137,11 @@ Public Class TFixtureModul
 
             vRotVektorChild = New Vector3(CurChild.RotX, CurChild.RotY, CurChild.RotZ)
 
-            ' Taken against the child's own current rotation, so adding it below brings the child
-            ' to the module's new angle.
-            vRotXDif = vRotationDif.X - vRotVektorChild.X
-            vRotYDif = vRotationDif.Y - vRotVektorChild.Y
-            vRotZDif = vRotationDif.Z - vRotVektorChild.Z
+            ' Taken against the module's current rotation, so adding it below keeps the child's
+            ' rotation relative to the module.
+            vRotXDif = vRotationDif.X - MyBase.RotX
+            vRotYDif = vRotationDif.Y - MyBase.RotY
+            vRotZDif = vRotationDif.Z - MyBase.RotZ
             vRotationVector = New Vector3(vRotXDif, vRotYDif, vRotZDif)
 
             ' 57.29577951308232 is 180/π, turning degrees into radians, e.g. 90 gives 1.5708. The
