@@ -376,9 +376,13 @@ Public Property InPowerDelay() As Single
         For Each vChild In n.Childs
             If ((TypeOf vChild Is TNozzle) = False) Then
                 For Each vChild2 In vChild.Childs
-                    vNozzles = FindNozzle(vChild2)
-                    If Not vNozzles Is Nothing Then
-                        vList.AddRange(vNozzles)
+                    If (TypeOf vChild2 Is TNozzle) Then
+                        vList.Add(CType(CObj(vChild2), TNozzle))
+                    Else
+                        vNozzles = FindNozzle(vChild2)
+                        If Not vNozzles Is Nothing Then
+                            vList.AddRange(vNozzles)
+                        End If
                     End If
                 Next
             Else
