@@ -38,7 +38,7 @@ Public Class TImportStreamWECS
 
         ' Initialize FileStream and
         ' Create StreamBuffer
-        Dim fs As New FileStream(File.FullName, FileMode.Open)
+        Dim fs As New FileStream(File.FullName, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)
         ' These 101 bytes cover offsets 0 to 98, which is the whole part of the header read here.
         Dim StreamBuffer As Byte() = New Byte(100) {}
         Dim FileIndicator1, FileIndicator2 As Byte
