@@ -36,8 +36,9 @@ Public Class TRealizzerStreamRecorder
         Buffer.Clear()
 
         CreateTempHelper(mProject, tmpChanList)
-        OpenFile(StreamFile, FramesPerSecond)
+        If OpenFile(StreamFile, FramesPerSecond) = False Then Return
         Dim CurrentTime As Double = 0
+        Try
 
         SEQ.DontPlayMusic = True
         SEQ.PlaySequence(CurrentTime, 0, tmpChanList, True)
@@ -76,7 +77,9 @@ Public Class TRealizzerStreamRecorder
             ' complete record.
             If IsCancel Then Exit Do
         Loop
-        CloseFile()
+        Finally
+            CloseFile()
+        End Try
         SEQ.StopSequence(CurrentTime, tmpChanList, tmpFadeMath, False)
         SEQ.DontPlayMusic = False
         tmpFadeMath = Nothing
@@ -212,7 +215,7 @@ Public Class TRealizzerStreamRecorder
             End If
 
             LastFrame = -1
-            Watch.Stop()
+            Watch.Reset()
             Return True
         Catch ex As Exception
             CloseFile()
@@ -248,8 +251,9 @@ Public Class TRealizzerStreamRecorder
         ' Errors from Close are swallowed.
         Try
             MyStream.Close()
-            MyStream = Nothing
         Catch ex As Exception
+        Finally
+            MyStream = Nothing
         End Try
 
     End Sub
