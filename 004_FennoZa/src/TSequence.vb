@@ -55,6 +55,7 @@ Partial Public Class TSequence
         ' MemberwiseClone is shallow. Tracks and DetailMarker are deep-copied below, while
         ' SceneList, ThemeMarker and other references stay shared with the original.
         Dim sq As TSequence = MemberwiseClone()
+        sq.lstRunningCuelists = New List(Of TBlock)
         sq.Tracks = New List(Of TTrack)
         For Each Tr As TTrack In Tracks
             sq.Tracks.Add(Tr.Clone)
@@ -610,12 +611,14 @@ Partial Public Class TSequence
             Dim tempSQ As TSequence = BLK.TempTrack.objTrackSequence
             ' A child is not stopped when it runs past its own length. It ends only when the
             ' parent stops its block.
-            tempSQ.IsChildSequence = True
             ' A tick usually lands after RealStartTime. The child therefore starts at the elapsed
             ' offset, so it stays in step with the parent even when it is entered mid-block.
-            Dim tmpSequenzeTime As Double = _RealSongPosition - BLK.RealStartTime
-            tempSQ.PlaySequence(MFCTime, tmpSequenzeTime, ChannelInfo, _UsedPrevTime)
-            lstInternRunningSequenes.Add(tempSQ)
+            If Not tempSQ Is Nothing Then
+                tempSQ.IsChildSequence = True
+                Dim tmpSequenzeTime As Double = _RealSongPosition - BLK.RealStartTime
+                tempSQ.PlaySequence(MFCTime, tmpSequenzeTime, ChannelInfo, _UsedPrevTime)
+                lstInternRunningSequenes.Add(tempSQ)
+            End If
 
         ElseIf BLK.TempTrack.TrackType = TTrackTypes.TT_Audio Then
             If Not BLK.TempTrack.objAudio Is Nothing Then
@@ -719,8 +722,10 @@ Partial Public Class TSequence
             Dim tempSQ As TSequence = BLK.TempTrack.objTrackSequence
             ' A tracking sub-sequence block stops its child with HoldTracking set, so the child's
             ' chasers and block states are left untouched.
-            tempSQ.StopSequence(MFCTime, ChannelInfo, FadeMath, BLK.Tracking)
-            lstInternRunningSequenes.Remove(tempSQ)
+            If Not tempSQ Is Nothing Then
+                tempSQ.StopSequence(MFCTime, ChannelInfo, FadeMath, BLK.Tracking)
+                lstInternRunningSequenes.Remove(tempSQ)
+            End If
 
         ElseIf BLK.TempTrack.TrackType = TTrackTypes.TT_Audio Then
             If Not BLK.TempTrack.objAudio Is Nothing And DontPlayMusic = False Then
@@ -737,7 +742,7 @@ Partial Public Class TSequence
 
         Try
             For Each Block As TBlock In lstRunningCuelists
-                Dim StopTime As Double = Block.StartTime
+                Dim StopTime As Double = Block.CueList.TempStartTime
                 For Each itm As tpCueListItem In Block.CueList.Items
                     Dim insertTimeStart As Double = Block.CueList.TempStartTime + itm.StartAt
                     ' Item end is its start plus in fade, in delay, out fade and out delay. For
