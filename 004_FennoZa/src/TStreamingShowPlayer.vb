@@ -114,7 +114,7 @@ Public Class TStreamingShowPlayer
 
         ' Opened outside the Try, so an open failure reaches the caller instead of returning
         ' False.
-        Dim FS As FileStream = New FileStream(File.FullName, FileMode.Open)
+        Dim FS As FileStream = New FileStream(File.FullName, FileMode.Open, FileAccess.Read)
         Try
             Dim ByteList As Byte()
             ReDim ByteList(11)
@@ -258,7 +258,7 @@ Public Class TStreamingShowPlayer
         LoadMsgCues(File)
         PointerMsgCue = 0
         ' Opened outside the Try, so an open failure reaches the caller.
-        mShowStream = New FileStream(File.FullName, FileMode.Open)
+        mShowStream = New FileStream(File.FullName, FileMode.Open, FileAccess.Read)
         _OldSongTime = -1
         _AktFrameNumber = 0
         _Name = File.Name
@@ -280,7 +280,11 @@ Public Class TStreamingShowPlayer
             If ByteList(8) <> 78 Then FileIsValid = False
             If ByteList(9) <> 67 Then FileIsValid = False
             If ByteList(10) <> 69 Then FileIsValid = False
-            If FileIsValid = False Then Return False
+            If FileIsValid = False Then
+                mShowStream.Close()
+                mShowStream = Nothing
+                Return False
+            End If
 
             _FileVersion = ByteList(11) & "." & ByteList(12)
             _Duration = 25
