@@ -14,6 +14,7 @@ Public Class TStreamingShowWriter
 
         If File.Exists Then File.Delete()
         Dim fs As New System.IO.FileStream(File.FullName, IO.FileMode.Create)
+        Try
         Dim HeaderBuffer As New List(Of Byte)
         HeaderBuffer.AddRange(New Byte() {83, 78, 45, 80, 65}) 'SN-PA
         Dim info As String = FromProject.PatchFixInfo
@@ -83,6 +84,9 @@ Public Class TStreamingShowWriter
         fs = Nothing
         FinalBuffer = Nothing
         BodyPatchBuffer = Nothing
+        Finally
+            If fs IsNot Nothing Then fs.Close()
+        End Try
     End Sub
 
     ''' <summary>
@@ -137,6 +141,7 @@ Public Class TStreamingShowWriter
             Dim tmpTransform As New TTransformer
             CreateTempHelper(mProject, tmpChanList)
             Dim SongPosition As Double = 0
+            Try
             Seq.DontPlayMusic = True
             Seq.PlaySequence(SongPosition, 0, tmpChanList, True)
             Dim Framenumber As Integer
@@ -147,8 +152,9 @@ Public Class TStreamingShowWriter
 
                 Dim mDMXData() As TTransformer.tpByteArray = tmpTransform.Transforming(TTransformer.ComputeModes.Normal, False, SongPosition, mProject, tmpChanList, tmpFadeMath, Framenumber, False, False, False, False)
 
-                Dim INTTime As Integer = Int(SongPosition * 25)
+                Dim INTTime As Integer = StreamAppendCount
                 AddDataToStream(fs, INTTime, mDMXData)
+                StreamAppendCount += 1
 
                 SongPosition += 1 / 25
                 If SongPosition >= Seq.SequenceLenght Then Exit Do
@@ -164,8 +170,10 @@ Public Class TStreamingShowWriter
                 HistoryCount += 1
 
             Loop
+            Finally
             Call Seq.StopSequence(SongPosition, tmpChanList, tmpFadeMath, False)
             Seq.DontPlayMusic = False
+            End Try
 
             ' Also True after cancel; the file then ends with the last written frame.
             Return True
@@ -218,7 +226,7 @@ Public Class TStreamingShowWriter
     ''' </summary>
     Public Sub CopyAudio(ByVal SourceFile As System.IO.FileInfo, ByVal DestFile As System.IO.FileInfo)
         Dim Ptr As Int64
-        Dim mFrom As New IO.FileStream(SourceFile.FullName, IO.FileMode.Open)
+        Dim mFrom As New IO.FileStream(SourceFile.FullName, IO.FileMode.Open, IO.FileAccess.Read, IO.FileShare.Read)
         Dim mTO As New System.IO.FileStream(DestFile.FullName, IO.FileMode.Create)
         Dim GaugeHist As Integer = 0
         Dim mLength As Int64 = SourceFile.Length
