@@ -248,7 +248,7 @@ Public Class TSyncronizer
                                         Case "uint32" : FoundProperty.SetValue(TmpFix, CUInt(Val), Nothing)
                                         Case "uint64" : FoundProperty.SetValue(TmpFix, CULng(Val), Nothing)
                                         Case "uinteger" : FoundProperty.SetValue(TmpFix, CUInt(Val), Nothing)
-                                        Case "long" : FoundProperty.SetValue(TmpFix, CLng(Val), Nothing)
+                                        Case "long", "int64" : FoundProperty.SetValue(TmpFix, CLng(Val), Nothing)
                                     End Select
                                     Exit For
                                 End If
