@@ -11,7 +11,7 @@ Partial Public Class TTransformer
   ''' valve comes earlier in the parameter; otherwise it sees the previous frame.
   ''' </summary>
   Public _OutputPostTransform(65535) As Integer 'Daten nach transformieren
-  Public _OutputByAddress(65535) As Byte
+  Public _OutputByAddress(65536) As Byte
   Public _InputByAddress(65535) As Byte
   ''' <summary>
   ''' Cleared on every pass, so UIDs not written in this pass read 0.
@@ -287,7 +287,7 @@ Partial Public Class TTransformer
                     DMXValueFaderTransforms = CheckHighLight(PRJ, ChannelList, FadeMath, Func, DMXValueFaderTransforms)
                     DMXValueWithOutCurve = CheckHighLight(PRJ, ChannelList, FadeMath, Func, DMXValueWithOutCurve)
                   Else
-                    If Fx.Selected Then SelectedUID = Fx.SelectionIndex
+                    If Fx.Selected Then SelectedUID = Fx.SelectionIndex Else SelectedUID = 0
                     If PRJ.States.HighLightedIndex = SelectedUID Then
                       DMXValueFaderTransforms = CheckHighLight(PRJ, ChannelList, FadeMath, Func, DMXValueFaderTransforms)
                       DMXValueWithOutCurve = CheckHighLight(PRJ, ChannelList, FadeMath, Func, DMXValueWithOutCurve)

@@ -65,7 +65,8 @@ Partial Public Class TTransformer
     AktCueList = Nothing
   End Sub
   ''' <summary>
-  ''' Buffers indexed by UID or by linear DMX address hold 65536 entries (0..65535), and each of the
+  ''' Buffers indexed by UID or by linear DMX address hold 65536 entries (0..65535), _OutputByAddress
+  ''' one more for line 127 channel 512 (65536), and each of the
   ''' 128 universes gets a 513-byte DMXData. ArtNetMerge has 129 entries but only 0..127 are filled
   ''' here. _OldData is not cleared, so the first frame after RESET only records values that differ
   ''' from before.
@@ -73,7 +74,7 @@ Partial Public Class TTransformer
   Public Sub RESET()
     ReDim _OutputPostTransform(65535)
     ReDim _OutputDMXValue(65535)
-    ReDim _OutputByAddress(65535)
+    ReDim _OutputByAddress(65536)
     ReDim _InputByAddress(65535)
     ReDim _SendData(127)
     ReDim _CueListValueByUID(65535)
