@@ -44,7 +44,9 @@ Public Class TUserEffect
     End Sub
 
     Public Function Clone() As Object
-        Return MemberwiseClone()
+        Dim c As TUserEffect = CType(MemberwiseClone(), TUserEffect)
+        c.mFX = CType(mFX.Clone(), Single())
+        Return c
     End Function
     Public Overrides Function ToString() As String
         Return (Name)
@@ -85,6 +87,7 @@ Public Class TUserEffect
             Oldx = K
             Oldy = y
         Next
+        g.Dispose()
         Return (tmpImage)
 
     End Function
