@@ -72,9 +72,10 @@ Public Class TVideoStream
 
             Dim Data() As TTransformer.tpByteArray = tmpTransform.Transforming(TTransformer.ComputeModes.Normal, False, SongPosition, mProject, tmpChanList, tmpFadeMath, Framenumber, False, False, False, False)
 
-            ' Floors to the frame index, e.g. 1.02 s at 30 fps gives 30.
-            Dim INTTime As Integer = Int(SongPosition * FramesPerSecond)
+            ' Frame index counted from zero, e.g. 1.02 s at 30 fps is frame 30.
+            Dim INTTime As Integer = frameCounter
             AddDataToStream(INTTime, Data, tmpTransform)
+            frameCounter += 1
 
             ' About SequenceLenght * FPS frames are written, e.g. 10 s at 30 fps gives about 300.
             ' Summing 1/FPS can shift the last one.
@@ -213,8 +214,10 @@ Public Class TVideoStream
 
         For ptr As Integer = 0 To 127
             If Data(ptr) IsNot Nothing Then
-                If Data(ptr).SendBytes IsNot Nothing Then tmpList.AddRange(Data(ptr).SendBytes.ToArray)
-                Data(ptr).SendBytes.Clear()
+                If Data(ptr).SendBytes IsNot Nothing Then
+                    tmpList.AddRange(Data(ptr).SendBytes.ToArray)
+                    Data(ptr).SendBytes.Clear()
+                End If
             End If
         Next
 
@@ -239,14 +242,14 @@ Public Class TVideoStream
 
 
     ''' <summary>
-    ''' Returns False if the file is missing, fails to parse or throws. FileMode.Open without an
-    ''' access argument opens for read and write, so a read-only file fails.
+    ''' Returns False if the file is missing, fails to parse or throws. The file is opened for
+    ''' reading only.
     ''' </summary>
     Public Function Load(ByVal File As System.IO.FileInfo) As Boolean
 
         If File.Exists = False Then Return False
         Try
-            Dim fs As New IO.FileStream(File.FullName, IO.FileMode.Open)
+            Dim fs As New IO.FileStream(File.FullName, IO.FileMode.Open, IO.FileAccess.Read)
             Dim fLange As Integer = fs.Length
             ' The array is one byte longer than the file, so Buffer ends with an extra zero byte.
             Dim bb(0 To fLange) As Byte
@@ -297,7 +300,7 @@ Public Class TVideoStream
         Dim StartOffset As Integer = 6 + 1 + 4
         If Len < 0 OrElse Len > Buffer.Count - StartOffset Then Return False
         ' A UID out of range is skipped instead of stopping the load.
-        For Frame As Integer = 0 To Len Step 7
+        For Frame As Integer = 0 To Len - 7 Step 7
             Dim Offset As Integer = Frame + StartOffset
             If Offset > Buffer.Count - 7 Then Exit For
             Dim UID As Integer = BitConverter.ToInt32(Buffer.ToArray, Offset)
