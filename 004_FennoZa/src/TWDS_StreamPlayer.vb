@@ -51,7 +51,7 @@ Partial Public Class TWDS_StreamPlayer
         ' Any previously opened file is released first, so one player holds at most one stream.
         Me.CloseStream()
 
-        Me.FileStream = New System.IO.FileStream(File.FullName, FileMode.Open)
+        Me.FileStream = New System.IO.FileStream(File.FullName, FileMode.Open, FileAccess.Read)
 
         If Me.FileStream Is Nothing Then Return False
 
@@ -100,7 +100,7 @@ Partial Public Class TWDS_StreamPlayer
 
     Public Function Clock(ByVal SongPosition As Double) As Byte()
 
-        If SongPosition < Me.CurrentTimeInStream Then
+        If SongPosition < Me.CurrentTimeInStream AndAlso Me.CurrentTimeInStream - SongPosition <= 1.0R Then
             'We never should have higher rates as 25Hz = 40ms.
             Return Nothing
         End If
