@@ -173,6 +173,20 @@ Public Class ControlTests
         Assert.Equal(60, f.Value)
     End Sub
 
+    ' Rule (R1): a slow drag, one pixel per move, on a small range still moves Value.
+    <Fact>
+    Public Sub Fader_SlowDragOnSmallRangeMovesValue()
+        Dim f As New TFader With {.Size = New Size(31, 203), .Max = 50, .Value = 25}
+        Shot(f) ' 143 px for 0..50: 0.35 a pixel
+        f.Down(Mouse(10, 100))
+        f.Drag(Mouse(10, 100))
+        Dim v0 = f.Value
+        For i = 1 To 20
+            f.Drag(Mouse(10, 100 - i))
+        Next
+        Assert.Equal(v0 + 7, f.Value) ' 20 * 50 / 143 = 7.0
+    End Sub
+
     ' Rule (R3): a set tick index reads back as that index.
     <Fact>
     Public Sub DrehCoder_RastIndexReadsBackTheSetIndex()
