@@ -198,6 +198,18 @@ Public Class ControlTests
         Assert.Equal(11.0, t.TimeLeft, 3)
     End Sub
 
+    ' Rule (J9): a fling toward before time 0 ends at 0.
+    <Fact>
+    Public Sub TimeLine_FlingPastTheStartEndsAtZero()
+        Dim t As New dradatoTimeline With {.Size = New Size(1000, 343), .TimeLeft = 1}
+        Dim y = CInt(343 * 0.65) + 5
+        Mouse(t, "Down", 300, y)
+        Mouse(t, "Move", 400, y)        ' 1 s to the right: the view is at 0
+        Mouse(t, "Up", 400, y)
+        Pump(300)
+        Assert.Equal(0.0, t.TimeLeft, 3)
+    End Sub
+
     <Fact>
     Public Sub J10_HVListBox_ClickRaisesClickOnIconForItemUnderMouse_DragDoesNot()
         Dim l As New HVListBox With {.Size = New Size(425, 385)}
@@ -214,6 +226,24 @@ Public Class ControlTests
         Mouse(l, "Move", 120, 50)       ' a 30 px drag scrolls, it is no click
         Mouse(l, "Up", 120, 50)
         Assert.Equal({"k2"}, hits)
+    End Sub
+
+    ' Rule (J10): the hit test counts from the left margin the items are painted at; a selected item
+    ' without an image of its own paints.
+    <Fact>
+    Public Sub HVListBox_ClickPicksThePaintedItemAndSelectedItemWithoutImagePaints()
+        Dim l As New HVListBox With {.Size = New Size(425, 385)}
+        Dim a = l.AddHorizontalArea("Row", "r")
+        For i = 0 To 2
+            a.AddItem("I" & i, Nothing, "k" & i)
+        Next
+        Dim hits As New List(Of String)
+        AddHandler l.ClickOnIcon, Sub(s, ar, it) hits.Add(it.Key)
+        Mouse(l, "Down", 82, 50)        ' (82 - 5) / 80: first item, painted at 5..85
+        Mouse(l, "Up", 82, 50)
+        Assert.Equal({"k0"}, hits)
+        Assert.True(a.Items(0).Selected)
+        Paint(l)
     End Sub
 
     <Fact>
@@ -240,6 +270,9 @@ Public Class ControlTests
         Mouse(lp.Controls(0), "Up", 5, 5)
         Assert.Equal("DU", log)
         Assert.Equal("Go", CType(lp.Clone(), LP_Button).ButtonText)
+        Dim copy = CType(lp.Clone(), LP_Button)
+        copy.ButtonText = "Stop"        ' the copy is a button of its own
+        Assert.Equal("Go", lp.ButtonText)
     End Sub
 
     <Fact>
