@@ -31,7 +31,8 @@ Public Class EngineTests
         Return p.FadeMath.GetValue(t, p.ChannelList.PFunction(uid)).AfterFXValue
     End Function
 
-    ' F4: a sequence with a scene track, a message track and a marker is stored as XML and loads back.
+    ' F4: a sequence with a scene track, a message track and a marker is stored as XML and loads back;
+    ' a cue list used by two blocks is stored once and both blocks load with it.
     <Fact>
     Public Sub F4_StoreAndLoadSequence_RoundTrips()
         Dim d = TempDir()
@@ -41,6 +42,11 @@ Public Class EngineTests
         sq.Tracks.Add(tr)
         Dim mt As New TTrack With {.TrackType = TTrackTypes.TT_Message, .objMessageCue = New TMsgCue With {.Message = "hello", .VirtualMasterID = 4}}
         sq.Tracks.Add(mt)
+        Dim cl As New TCueList
+        Dim ct As New TTrack With {.TrackType = TTrackTypes.TT_CueList}
+        ct.Blocks.Add(New TBlock With {.StartTime = 1, .Lenght = 2, .CueList = cl, .CueListGUID = cl.GUID})
+        ct.Blocks.Add(New TBlock With {.StartTime = 6, .Lenght = 2, .CueList = cl, .CueListGUID = cl.GUID})
+        sq.Tracks.Add(ct)
         sq.DetailMarker.Add(New TSequenceMarker With {.Name = "M", .OnTime = 7})
         Dim file As New FileInfo(Path.Combine(d.FullName, "fullsequence.xml"))
         Assert.True(FileIO.StoreSequence(file, sq, New TChannelList))
@@ -53,6 +59,7 @@ Public Class EngineTests
         Assert.Equal("hello", back.Tracks(1).objMessageCue.Message)
         Assert.Equal(4, back.Tracks(1).objMessageCue.VirtualMasterID)
         Assert.Equal("M", back.DetailMarker.Single().Name)
+        Assert.Same(back.CueLists.Single(), back.Tracks(2).Blocks(1).CueList)
         d.Delete(True)
     End Sub
 
@@ -84,6 +91,35 @@ Public Class EngineTests
         Assert.Equal({"played", "stopped"}, events.ToArray())
     End Sub
 
+    ' F5: a sub-sequence block with no sequence assigned is passed over; a copy of a sequence
+    ' runs its cue lists on its own while the original starts.
+    <Fact>
+    Public Sub F5_EmptySubSequenceAndCopiedSequence()
+        Dim p = Rig()
+        Dim sub1 As New TSequence With {.SequenceLenght = 5}
+        Dim st As New TTrack With {.TrackType = TTrackTypes.TT_Sequence}
+        st.Blocks.Add(New TBlock With {.StartTime = 0, .Lenght = 1})
+        sub1.Tracks.Add(st)
+        sub1.PlaySequence(0, 0, p.ChannelList, False)
+        sub1.Clock(0, p.FadeMath, p.ChannelList)
+        sub1.Clock(2, p.FadeMath, p.ChannelList)
+        Assert.Equal(2.0, sub1.SongPosition)
+
+        Dim cl As New TCueList With {.Loops = 1}
+        cl.Items.Add(New tpCueListItem With {.StartAt = 1, .Tracking = False, .Scene = Scene(5, 30000)})
+        Dim sq As New TSequence With {.SequenceLenght = 20}
+        Dim tr As New TTrack With {.TrackType = TTrackTypes.TT_CueList}
+        tr.Blocks.Add(New TBlock With {.StartTime = 0, .Lenght = 10, .CueList = cl})
+        sq.Tracks.Add(tr)
+        Dim c = CType(sq.Clone(), TSequence)
+        c.PlaySequence(0, 0, p.ChannelList, False)
+        c.Clock(0, p.FadeMath, p.ChannelList)
+        sq.PlaySequence(0, 0, p.ChannelList, False)
+        c.Clock(1, p.FadeMath, p.ChannelList)
+        Level(p, 5, 1)
+        Assert.Equal(30000, Level(p, 5, 1.1))
+    End Sub
+
     ' F6: a scene executed with a 2 s fade gives the midway value halfway through and the full value at the end.
     <Fact>
     Public Sub F6_SceneFade_MidwayAndEnd()
@@ -92,6 +128,17 @@ Public Class EngineTests
         Assert.Equal(0, Level(p, 5, 10))
         Assert.Equal(20000, Level(p, 5, 11))
         Assert.Equal(40000, Level(p, 5, 12))
+    End Sub
+
+    ' F6: a copied user effect is changed through its indexer without changing the original.
+    <Fact>
+    Public Sub F6_UserEffectCopy_IsIndependent()
+        Dim e = TUserEffect.CreateSinus()
+        Dim v = e(90)
+        Dim c = CType(e.Clone(), TUserEffect)
+        c(90) = v - 0.5F
+        Assert.Equal(v, e(90))
+        Assert.Equal(v - 0.5F, c(90))
     End Sub
 
     ' F7: Transforming (normal and threaded) puts a function's value at its DMX address in the

@@ -41,13 +41,15 @@ Public Class JobTests
         d.Delete(True)
     End Sub
 
-    ' F2: a fixture exported to .snf imports back with its functions; an aggregate of two
-    ' fixtures imports back as two fixtures.
+    ' F2: a fixture exported to .snf imports back with its functions and their profile values; an
+    ' aggregate of two fixtures imports back as two fixtures; a missing aggregate gives False.
     <Fact>
     Public Sub F2_FixtureSnfAndAggregate_ImportBack()
         Dim d = TempDir()
         Dim src = d.CreateSubdirectory("fix")
-        Assert.True(FileIO.ExportFixtureXML(New FileInfo(Path.Combine(src.FullName, "fixtureinfo.xml")), MakeFixture("RGB Par", 0, 1, 1, 2)))
+        Dim par = MakeFixture("RGB Par", 0, 1, 1, 2)
+        par.Parameters(0).Functions(0).PreProfile.SetValue(10, 99)
+        Assert.True(FileIO.ExportFixtureXML(New FileInfo(Path.Combine(src.FullName, "fixtureinfo.xml")), par))
         Dim snf As New FileInfo(Path.Combine(d.FullName, "rgbpar.snf"))
         Assert.True(FileIO.CompressPath(src, New DirectoryInfo(snf.FullName)))
         Dim f = FileIO.ImportFixture(snf)
@@ -55,6 +57,7 @@ Public Class JobTests
         Assert.Equal("rgbpar.snf", f.FixtureRessourceFile)
         Assert.Equal({"Dimmer", "Red"}, f.Parameters(0).Functions.Select(Function(x) x.Name).ToArray())
         Assert.Equal(3, f.Parameters(0).Functions(1).ChannelFine)
+        Assert.Equal(99, f.Parameters(0).Functions(0).PreProfile.GetValue(10))
 
         Dim agg As New FileInfo(Path.Combine(d.FullName, "two.agg"))
         Dim fixes As New List(Of TFixture) From {MakeFixture("A", 0, 1, 1, 2), MakeFixture("B", 0, 4, 3, 4)}
@@ -62,6 +65,7 @@ Public Class JobTests
         Dim back As New List(Of TFixture), pat As New List(Of TScene)
         Assert.True(FileIO.ImportAggregat(agg, d, back, pat))
         Assert.Equal({"A", "B"}, back.Select(Function(x) x.Name).ToArray())
+        Assert.False(FileIO.ImportAggregat(New FileInfo(Path.Combine(d.FullName, "missing.agg")), d, New List(Of TFixture), New List(Of TScene)))
         d.Delete(True)
     End Sub
 
@@ -113,17 +117,33 @@ Public Class JobTests
         s.Dispose()
     End Sub
 
-    ' F31: rotating a fixture module by 90° about Z turns its child about the module position and
-    ' adds the angle to the child's rotation.
+    ' F31: rotating a fixture module by 90° about Z turns its children about the module position and
+    ' adds the angle to each child's own rotation.
     <Fact>
     Public Sub F31_ModuleRotationMovesChildren()
         Dim m As New TFixtureModul(5, 0, 0)
         Dim c As New TFixture With {.X = 15, .Y = 0, .Z = 0}
         m.FixturesInModul.Add(c)
+        Dim c2 As New TFixture With {.X = 5, .Y = -10, .Z = 0, .RotZ = 30}
+        m.FixturesInModul.Add(c2)
         m.RotZ = 90
         Assert.Equal(5.0, c.X, 3)
         Assert.Equal(10.0, c.Y, 3)
         Assert.Equal(90.0, c.RotZ, 3)
         Assert.Equal(90.0, m.RotZ, 3)
+        Assert.Equal(15.0, c2.X, 3)
+        Assert.Equal(0.0, c2.Y, 3)
+        Assert.Equal(120.0, c2.RotZ, 3)
+    End Sub
+
+    ' Rule: GetNozzles finds a fountain's nozzles at any depth below objects that are not nozzles.
+    <Fact>
+    Public Sub Fountain_GetNozzlesFindsDeepNozzle()
+        Dim f As New TFountainObject
+        Dim a As New TNullObject, b As New TNullObject, n As New TNozzle
+        b.Childs.Add(n)
+        a.Childs.Add(b)
+        f.Childs.Add(a)
+        Assert.Same(n, Assert.Single(f.GetNozzles()))
     End Sub
 End Class

@@ -84,8 +84,8 @@ Public Class NetworkTests
 #End Region
 
     ' F9: two Art-Net peers on loopback: poll and poll reply (sent to the set address, not
-    ' broadcast), DMX of a universe, TOD request and TOD data, an RDM command answered through
-    ' the node, and the node configuration.
+    ' broadcast), DMX of a universe (0 to 255 are kept), TOD request and TOD data, an RDM command
+    ' answered through the node, and the node configuration.
     <Fact>
     Public Sub F9_ArtNetPeersExchangePollDmxTodRdmAndConfig()
         Dim Ctrl As New TArtNet, Node As New TArtNet With {.PollReplyAddress = CtrlIP}
@@ -115,6 +115,8 @@ Public Class NetworkTests
             Ctrl.SendUniverse(New List(Of IPAddress) From {NodeIP}, 2)
             WaitFor(Function() Node.ReadDMX(2, 1) = 200)
             Assert.Equal(7, Node.GetDMXbyUniverse(2)(511))
+            Ctrl.WriteDMX(255, 1, 9)
+            Assert.Equal(9, Ctrl.ReadDMX(255, 1))
 
             Ctrl.ArtTodRequest(2, NodeIP.ToString)
             WaitFor(Function() Tod IsNot Nothing)
@@ -194,6 +196,17 @@ Public Class NetworkTests
             RemoveHandler RDMTools.RDM_COMMAND, AddressOf Respond
             RemoveHandler RDMTools.RDM_DISCOVERY, AddressOf RespondBranch
         End Try
+    End Sub
+
+    ' F11: a double-word parameter value is sent as four bytes (data length 4), high byte first.
+    <Fact>
+    Public Sub F11_DwordParameterSentAsFourBytes()
+        Dim Dev As New RDMDevice(Devs(0).UID, 0)
+        Dim Sent As List(Of Byte) = Nothing
+        AddHandler Dev.RDM_COMMAND, Sub(L As Integer, Req As List(Of Byte), ByRef Rec As List(Of Byte), ByRef St As Integer) Sent = Req
+        Dim Par As New RDMDefines.PARAMETER_INFO_DESCRIPTION(&H8003, "x", RDMDefines.COMMAND_CLASS_DEFINES.CC_GET_SET, RDMDefines.DATA_TYPE_DEFINES.DS_UNSIGNED_DWORD)
+        Assert.True(Dev.WriteParameterValue(0, CtrlUID, Par, "65536"))
+        Assert.Equal(New Byte() {4, 0, 1, 0, 0}, Sent.Skip(23).Take(5))
     End Sub
 
     ' F12: the DPR card (stand-in with a loop cable per line): DMX written to a line is read

@@ -54,8 +54,8 @@ Public Class StreamTests
     End Function
 
     ' F18: the patch holds the licence bytes and 12-byte records (UID, line, address, masters,
-    ' height 40 -> 102); the show has 50 records for 2 s at 25 fps, frame numbers summed in 1/25 s
-    ' steps (0 to 49), the dimmer's UID = 200 first in frame 26; the audio copy is byte-equal.
+    ' height 40 -> 102); the show has 50 records for 2 s at 25 fps, numbered 0 to 49 in order, the
+    ' dimmer's UID = 200 first in frame 26; the audio copy is byte-equal.
     <Fact>
     Public Sub F18_WritePatchShowAndAudio_ReadBack()
         Dim d = TempDir(), p = Rig(), w As New TStreamingShowWriter
@@ -81,6 +81,7 @@ Public Class StreamTests
         Assert.Equal(50, recs.Count)
         Assert.Equal(0, recs.First().Key)
         Assert.Equal(49, recs.Last().Key)
+        Assert.Equal(Enumerable.Range(0, 50), recs.Select(Function(r) r.Key))
         Assert.Equal(26, recs.First(Function(r) r.Value.ContainsKey(5) AndAlso r.Value(5) = 200).Key)
 
         Dim mp3 As New FileInfo(Path.Combine(d.FullName, "a.mp3"))
@@ -132,7 +133,7 @@ Public Class StreamTests
     End Sub
 
     ' F21: the Server V4 stream ("SN", version 15) carries UIDs, not addresses: the patched UIDs at
-    ' 0 ms, UID 5 = 200 at 1040 ms.
+    ' 0 ms, UID 5 = 200 at 1040 ms. A fixture up to the last channel of the last line (127) is exported too.
     <Fact>
     Public Sub F21_ServerV4Export_FramesByUid()
         Dim d = TempDir()
@@ -144,10 +145,20 @@ Public Class StreamTests
         Assert.Equal({0, 1040}, recs.Select(Function(r) r.Key).ToArray())
         Assert.Equal({5, 6}, recs(0).Value.Keys.OrderBy(Function(k) k).ToArray())
         Assert.Equal(CByte(200), recs(1).Value(5))
+
+        Dim p = Rig(), top = MakeFixture("B", 127, 510, 7, 8)
+        p.PatchObjectList.Add(top)
+        For Each fn In top.Parameters(0).Functions
+            p.ChannelList.SetInfo(fn.UID, top, top.Parameters(0), fn)
+        Next
+        Dim f2 As New FileInfo(Path.Combine(d.FullName, "top.sv4"))
+        Assert.True(New TExportStreamServerV4().BeginExport(p, Show(), f2, d))
+        Assert.Equal({5, 6, 7, 8}, Records(File.ReadAllBytes(f2.FullName), 17507, 2, 2)(0).Value.Keys.OrderBy(Function(k) k).ToArray())
         d.Delete(True)
     End Sub
 
-    ' F22: the .wds header reads back: version, name, length (+1 s), audio, volume, offset.
+    ' F22: the .wds header reads back: version, name, length (+1 s), audio, volume, offset; also
+    ' while another stream holds the file open for writing.
     <Fact>
     Public Sub F22_WdsHeader_ReadBack()
         Dim d = TempDir()
@@ -160,11 +171,15 @@ Public Class StreamTests
         Assert.Equal(0.5, h.AudioStartTime)
         Assert.Equal(CByte(80), h.AudioVolumen)
         Assert.Equal(3601.2, h.TimeCodeOffset, 3)
+        Using hold As New FileStream(Path.Combine(d.FullName, "show.wds"), FileMode.Open, FileAccess.ReadWrite, FileShare.Read)
+            Assert.Equal("show.wds", New TImportStreamWECS(New FileInfo(hold.Name)).ShowName)
+        End Using
         d.Delete(True)
     End Sub
 
     ' F23: a .wds opened as a stream sequence takes its header, and playing it puts the recorded
-    ' value on the function (the full frame at 1.04 s); stopping ends playback.
+    ' value on the function (the full frame at 1.04 s); stopping ends playback. The stream player,
+    ' sent back by more than a second, gives the frame at the new position (512 channels at 0 ms).
     <Fact>
     Public Sub F23_WdsPlayback_GivesRecordedValues()
         Dim d = TempDir(), p = Rig()
@@ -180,6 +195,12 @@ Public Class StreamTests
         sq.StopSequence(2, p.ChannelList, p.FadeMath, False)
         Assert.Equal(TSequencePlayingState.PS_Stop, sq.State)
         sq.Dispose()
+        Dim pl As New TWDS_StreamPlayer
+        Assert.True(pl.OpenStream(wds))
+        Assert.True(pl.Play(0))
+        Assert.NotNull(pl.Clock(1.5))
+        Assert.Equal(512 * 3, pl.Clock(0).Length)
+        pl.Dispose()
         d.Delete(True)
     End Sub
 
@@ -233,7 +254,7 @@ Public Class StreamTests
     End Sub
 
     ' F26: a video show file written from the sequence loads and plays the dimmer's value to its
-    ' address from 1.04 s on.
+    ' address from 1.04 s on; at 30 fps its frames are numbered 0, 1, 2, ... in order.
     <Fact>
     Public Sub F26_VideoStream_CreateLoadPlay()
         Dim d = TempDir()
@@ -247,6 +268,10 @@ Public Class StreamTests
         Assert.True(v.Clock(1.04))
         Assert.Equal(CByte(200), v.OutputByChannel(10))
         Assert.False(v.Clock(2.5))
+        Call New TVideoStream().CreateFromSequence(f, Show(), Rig(), New TTransformer, 30)
+        Dim b = File.ReadAllBytes(f.FullName)
+        Dim frames = Records(b, 11 + BitConverter.ToInt32(b, 7), 4, 4).Select(Function(r) r.Key).ToArray()
+        Assert.Equal(Enumerable.Range(0, frames.Length), frames)
         d.Delete(True)
     End Sub
 
