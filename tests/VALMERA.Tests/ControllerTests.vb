@@ -22,6 +22,18 @@ Public Class ControllerTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub P6_ScheduleClickWhileOfflineIsIgnored()
+        Controller.Start()
+        ' P6: without a controller connection a click on the schedule check box is ignored.
+        ENGINE.Network.Close()
+        Try
+            GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(MainForm.chkTimeplanerEnabled, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)})
+        Finally
+            ENGINE.Network.Begin()
+        End Try
+    End Sub
+
     ''' <summary>
     ''' A fixture patched at line 0 channel 7 as the Topview patches one; its home value set.
     ''' </summary>

@@ -128,6 +128,16 @@ Public Class LiveScriptHelpTests
     End Sub
 
     <Fact>
+    Public Sub P27_ColourSetWhileCheckedLeavesTheCheckedColourShown()
+        Dim btn As New TLivePanelButton
+        ' Colours set while checked are kept for the unchecked look; the checked ones stay shown.
+        btn.VisibleObject.Checked = True
+        btn.BackColor = Color.Blue
+        btn.ForeColor = Color.Yellow
+        Assert.Equal({btn.BackColor_Checked, btn.ForeColor_Checked}, {btn.VisibleObject.BackColor, btn.VisibleObject.ForeColor})
+    End Sub
+
+    <Fact>
     Public Sub P30_ScriptEditorSavesWecsScript()
         Program.Start()
         Assert.True(Common.Project_New(Program.NewName("p30")))

@@ -135,6 +135,21 @@ Public Class PatchTests
     End Sub
 
     <Fact>
+    Public Sub P9_FrameSelectsGroupsInTheOrderOfTheSelection()
+        Program.Start()
+        Assert.True(Common.Project_New(Program.NewName("p9")))
+        ' Selected before in the other order.
+        Dim A As New TWPSAggregat With {.Left = 0, .Top = 0, .Width = 10, .Height = 10, .LayerGUID = ENGINE.AktLayer.GUID, .SelectedIndex = 2}
+        Dim B As New TWPSAggregat With {.Left = 20, .Top = 0, .Width = 10, .Height = 10, .LayerGUID = ENGINE.AktLayer.GUID, .SelectedIndex = 1}
+        PROJECT.Aggregats.AddRange({A, B})
+        Dim TV As New frmTopView
+
+        TV.SelectFromFrame(ENGINE.AktLayer, New RectangleF(-5, -5, 50, 20))
+
+        Assert.Equal({A, B}, ENGINE.GetSelectedAggregatsOrderBySelection)
+    End Sub
+
+    <Fact>
     Public Sub P11_DragMovesSelectedAddressesAndAnOverlapRollsBack()
         NewProjectWithAssemblies("Pumps", 2)
         Dim F1 As TFixture = PROJECT.Aggregats(0).TempListFixtures(0)
@@ -161,6 +176,27 @@ Public Class PatchTests
             Drag(1, 2)
             Assert.Equal(New Integer() {1, 4}, {F1.DMXAddress, F2.DMXAddress})
             Assert.True(F1.IsPatched)
+        Finally
+            DP.Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub P11_ClickOnTheLastColumnHitsTheRowsLastCell()
+        NewProjectWithAssemblies("Pumps", 1)
+        Dim F As TFixture = PROJECT.Aggregats(0).TempListFixtures(0)
+        ' At the start of the second row; the first row's last cell is free.
+        F.DMXAddress = 33
+        ENGINE.CHANNELLIST.RestoreAddressList()
+        Screens.DisposeScreens()
+        Dim DP As New frmDMXPatch
+        DP.Show()
+        Application.DoEvents()
+        Try
+            Dim X As Integer = DP.pDraw.Width - 1
+            Run(DP, "pDraw_MouseDown", DP.pDraw, New MouseEventArgs(MouseButtons.Left, 1, X, 5, 0))
+            Run(DP, "pDraw_MouseUp", DP.pDraw, New MouseEventArgs(MouseButtons.Left, 1, X, 5, 0))
+            Assert.False(F.Selected)
         Finally
             DP.Close()
         End Try

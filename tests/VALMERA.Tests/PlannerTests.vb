@@ -162,6 +162,7 @@ Public Class PlannerTests
         Drop(f, dp, Row(2))
         Drop(f, dp, New Point(20, Row(4).Y))
         Assert.Equal({"", "", dp.GUID, "", "", "", ""}, wp.Items.Select(Function(i) i.DayplanGUID).ToArray)
+        Assert.Equal(dp.Name, wp.Items(2).DayplanName)
 
         Mouse(f, "OnMouseUp", Row(2), MouseButtons.Right)
         CType(Member(f, "CM1"), ContextMenuStrip).Close()
@@ -191,6 +192,14 @@ Public Class PlannerTests
         Assert.Equal({30, 6}, {w.Daynumber, w.MonthNumber})
         Run(f, "RemoveToolStripMenuItem_Click")
         Assert.Equal("day", Assert.Single(yp.Items).EventName)
+
+        ' Panned right and down, a click left of and above the grid hits no day.
+        Drop(f, wp, Cell(1, 1))
+        Dim first As TYearPlanItem = yp.Items(1)
+        Mouse(f, "OnMouseDown", New Point(0, 0), MouseButtons.Right)
+        Mouse(f, "OnMouseMove", New Point(100, 100), MouseButtons.Right)
+        Mouse(f, "OnMouseDown", New Point(20, 20))
+        Assert.False(first.Selected)
     End Sub
 
     <Fact>

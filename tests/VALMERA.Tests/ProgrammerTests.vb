@@ -249,6 +249,19 @@ Public Class ProgrammerTests
         Assert.True(Slot(g(0), TFunctionTypes.Tilt).Selected)
     End Sub
 
+    <Fact>
+    Public Sub P14_SlotSelectedBeforeItExistsStaysSelected()
+        Dim g As New List(Of TWPSAggregat)
+        Setup(g, New Point(0, 0))
+        ' A chaser whose clock has not run yet holds no slots.
+        Dim ch As New TWPSChaser(ENGINE)
+        Dim uid As Integer = UIDOf(g(0), TFunctionTypes.Dimmer)
+        ch.Programmer_SelectSlot(uid, True)
+        Assert.True(ch.Programmer_IsSlotSelected(uid))
+        Dim scene As TEffect_Scene = ch.Programmer_CreateScene
+        Assert.Equal(uid, Assert.Single(scene.Values).UID)
+    End Sub
+
     Private Class SingleNear
         Implements IEqualityComparer(Of Single)
         Public Function Equals1(x As Single, y As Single) As Boolean Implements IEqualityComparer(Of Single).Equals

@@ -173,9 +173,18 @@ Public Class RdmTests
         t.Start()
         Dim drop As New DragEventArgs(New DataObject(pump), 0, 10, 10, DragDropEffects.Move Or DragDropEffects.Link, DragDropEffects.Move)
         pDraw.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(pDraw, {drop})
-        t.Dispose()
         Assert.Same(pump, F.RDM_Devices.Single)
         Assert.Equal(F.FixGUID, pump.ConnectedFixtureGUID)
+
+        ' Dropped on another group (drawn on top), the device leaves the first fixture.
+        Dim F2 As New TFixture With {.DMXLine = 0, .DMXAddress = 9}
+        Dim Agg2 As New TWPSAggregat With {.LayerGUID = ENGINE.AktLayer.GUID, .Left = -100000, .Top = -100000, .Width = 200000, .Height = 200000}
+        Agg2.TempListFixtures.Add(F2)
+        PROJECT.Aggregats.Add(Agg2)
+        pDraw.GetType.GetMethod("OnDragDrop", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(pDraw, {drop})
+        t.Dispose()
+        Assert.Same(pump, F2.RDM_Devices.Single)
+        Assert.Empty(F.RDM_Devices)
 
         Program.Answers("MessageBoxForm") = DialogResult.Yes
         Try

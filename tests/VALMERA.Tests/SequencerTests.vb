@@ -120,6 +120,8 @@ Public Class SequencerTests
                    End Sub
         Drop(Seq, 0)
         Assert.Same(Seq, ENGINE.AktSequence)
+        ' A sequence shorter than the 10 s view does not scroll before its start.
+        Assert.Equal(0, frm.HScrollBar1.Minimum)
 
         ' One second is pDraw.Width / 10 pixels; each block is 1 s (its fade time) long.
         Dim S As Integer = pDraw.Width \ 10
@@ -141,6 +143,11 @@ Public Class SequencerTests
         Raise(pDraw, "OnMouseMove", Mouse(S * 4, 10))
         Raise(pDraw, "OnMouseUp", Mouse(S * 4, 10))
         Assert.Equal(1.5, B.StartTime, 1)
+
+        ' Dropped while scrolled down, a block lies where it was dropped.
+        frm.VScrollBar1.Value = 40
+        Drop(Scene, 0)
+        Assert.Equal(45.0F, Seq.Blocks(2).PositionY)
     End Sub
 
     <Fact>

@@ -146,6 +146,14 @@ Public Class ShowLibraryTests
         Assert.Equal(Path.Combine(Common.AktProjectPath.FullName, Path.GetFileName(Src)), A.AudioFilename)
         Assert.True(File.Exists(A.AudioFilename))
         Assert.Equal(Root.GUID, A.ParentGUID)
+
+        ' A file that cannot be copied (held open by another writer) adds no audio effect.
+        Dim Src2 As String = Path.Combine(Path.GetTempPath(), Program.NewName("song") & ".mp3")
+        Using Writer As New FileStream(Src2, FileMode.Create, FileAccess.Write, FileShare.None)
+            Typing.Pick(Src2)
+            Click("ImportAudiofileToolStripMenuItem_Click")
+        End Using
+        Assert.Same(A, PROJECT.Effects.OfType(Of TEffect_Audio).Single())
     End Sub
 
     <Fact>
@@ -218,6 +226,9 @@ Public Class ShowLibraryTests
         Dim Name As String = NewProject()
         PROJECT.Effects.Add(New TEffect_Sequence With {.Name = "Intro", .ParentGUID = Root.GUID})
         Dim Row As InputConnectorRow = SL.InputConnectorRow1
+        ' No action on the negative trigger: its fields cannot be edited.
+        Assert.False(Row.txtHint2.Enabled)
+        Assert.False(Row.cmbParameter2.Enabled)
         Row.cmbConnector.SelectedIndex = 2
         Row.cmbCommand2.SelectedIndex = 1
         Assert.Contains("Intro.wds", Row.cmbParameter2.Items.Cast(Of String))
