@@ -1,6 +1,6 @@
 /*
  * Stand-in for DPR.dll, the library of the DPR card (dual-ported RAM: 4 DMX lines, RDM wire,
- * console faders, buttons, LEDs, displays) that 004_FennoZa/src/DPR_RDM.vb talks to through
+ * console faders, buttons, LEDs, displays) that FennoZa/src/DPR_RDM.vb talks to through
  * <DllImport("DPR.dll")> OpenPort / WriteByte / ReadByte. Mono loads it as libDPR.so.
  *
  * The card is a plain 64 KiB byte memory: what is written at an address is read back there.

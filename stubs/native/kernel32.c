@@ -1,5 +1,5 @@
 /*
- * Stand-in for the one kernel32.dll function 004_FennoZa calls: RtlMoveMemory, declared in
+ * Stand-in for the one kernel32.dll function FennoZa calls: RtlMoveMemory, declared in
  * MTXDongle.vb as CopyMemByteToLong / CopyMemLongToByte (Declare Sub ... Lib "kernel32"
  * Alias "RtlMoveMemory"). MTXDongle's cipher helpers (reached from InitDongle) use it to move
  * the 4 bytes of an Integer to and from a Byte array. On Linux there is no kernel32;

@@ -1,6 +1,6 @@
 /*
  * Stand-in for matrix32.dll, the driver library of the copy-protection dongle that
- * 004_FennoZa/src/MTXDongle.vb talks to (Private Declare Function ... Lib "matrix32.dll").
+ * FennoZa/src/MTXDongle.vb talks to (Private Declare Function ... Lib "matrix32.dll").
  * Mono loads it as libmatrix32.so from the assembly's folder.
  *
  * There is no dongle here, and this library finds none: Dongle_Count gives 0 and every

@@ -1,6 +1,6 @@
 /*
  * Stand-in for synchroLocal.dll, the bridge to the 3D visualiser program that
- * 004_FennoZa/src/TSyncronizer.vb (text commands) and TTransformer.vb (the per-UID 3D buffer)
+ * FennoZa/src/TSyncronizer.vb (text commands) and TTransformer.vb (the per-UID 3D buffer)
  * call through <DllImport("synchroLocal.dll")>. Mono loads it as libsynchroLocal.so.
  *
  * There is no visualiser here; the bridge is looped: a command sent with SendV3DCommandEx is

@@ -1,6 +1,6 @@
 /*
  * Stand-in for usb2smpte.dll, the library of the USB SMPTE timecode interface that
- * 004_FennoZa/src/SMPTE.vb talks to (<DllImport("usb2smpte.dll", EntryPoint:="usb2smpte_...")>).
+ * FennoZa/src/SMPTE.vb talks to (<DllImport("usb2smpte.dll", EntryPoint:="usb2smpte_...")>).
  * Mono loads it as libusb2smpte.so.
  *
  * One interface is present, device number 0. Its generator and its reader are looped:

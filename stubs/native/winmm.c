@@ -1,6 +1,6 @@
 /*
  * Stand-in for the MIDI part of winmm.dll (Windows multimedia) that
- * 004_FennoZa/src/MIDIControl/midi.vb calls (Declare ... Lib "winmm.dll").
+ * FennoZa/src/MIDIControl/midi.vb calls (Declare ... Lib "winmm.dll").
  * Mono loads it as libwinmm.so.
  *
  * One MIDI output and one MIDI input, looped: a short message sent with midiOutShortMsg on
