@@ -190,7 +190,7 @@ Public Class ConfigTests
         d.Delete(True)
     End Sub
 
-    ' Rule (F38, FileIO.16.vb:84): a live-panel page keeps its own colours, and its controls keep
+    ' Rule (F38, FileIO.LivePanelXml.vb:84): a live-panel page keeps its own colours, and its controls keep
     ' their four colours, through the project file.
     <Fact>
     Public Sub LivePanelPageAndControlColours_SurviveProjectFile()
