@@ -351,7 +351,7 @@ Namespace WecsController
         ''' <summary>
         ''' DiscShortMessage, GetSensorDefinition, GetSensorValue, Identify: payload [UID 6][sub-device
         ''' 2, low byte first as RDMDevice.GetSubIDBytes gives it][one more byte for the last three:
-        ''' sensor number / identify 0-1] (frmShowLibrary.4.vb:26-34, frmMain.vb:334-337). The device
+        ''' sensor number / identify 0-1] (frmShowLibrary.RdmDeviceMenu.vb:26-34, frmMain.vb:334-337). The device
         ''' is looked for on every line. Replies start with the same UID and sub-device bytes:
         '''  DiscShortMessageReply: + [found 0/1][start address UInt16 LE][footprint UInt16 LE][personality][personality count][identify 0/1]
         '''  GetSensorDefinitionReply: + [found 0/1] + the RDM SENSOR_DEFINITION data (number, type, unit, prefix, range min/max, normal min/max as Int16 big-endian, record support, description)
