@@ -152,8 +152,7 @@ Public Class TStreamingShowWriter
 
                 Dim mDMXData() As TTransformer.tpByteArray = tmpTransform.Transforming(TTransformer.ComputeModes.Normal, False, SongPosition, mProject, tmpChanList, tmpFadeMath, Framenumber, False, False, False, False)
 
-                Dim INTTime As Integer = StreamAppendCount
-                AddDataToStream(fs, INTTime, mDMXData)
+                AddDataToStream(fs, StreamAppendCount, mDMXData)
                 StreamAppendCount += 1
 
                 SongPosition += 1 / 25

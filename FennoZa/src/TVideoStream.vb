@@ -73,8 +73,7 @@ Public Class TVideoStream
             Dim Data() As TTransformer.tpByteArray = tmpTransform.Transforming(TTransformer.ComputeModes.Normal, False, SongPosition, mProject, tmpChanList, tmpFadeMath, Framenumber, False, False, False, False)
 
             ' Frame index counted from zero, e.g. 1.02 s at 30 fps is frame 30.
-            Dim INTTime As Integer = frameCounter
-            AddDataToStream(INTTime, Data, tmpTransform)
+            AddDataToStream(frameCounter, Data, tmpTransform)
             frameCounter += 1
 
             ' About SequenceLenght * FPS frames are written, e.g. 10 s at 30 fps gives about 300.
