@@ -167,10 +167,7 @@ Public Class xButton
         Dim MySize As SizeF = e.Graphics.MeasureString(Button_Text, Me.Font)
 
         Dim TextColorBrush As New SolidBrush(Color_TextDefault)
-        If _Checked Then
-            TextColorBrush.Dispose()
-            TextColorBrush = New SolidBrush(Color_TextPressed)
-        End If
+        If _Checked Then TextColorBrush.Color = Color_TextPressed
 
         ' The text is centred using its measured size in the current font.
         e.Graphics.DrawString(Button_Text, Me.Font, TextColorBrush, CSng((Me.Width / 2) - MySize.Width / 2), CSng((Me.Height / 2) - MySize.Height / 2))

@@ -146,6 +146,9 @@ Public Class HVListBox
 			Dim ImX As Single = IPX + ((W / 2) - (ImW / 2))
 			Dim ImY As Single = IPY + ((H / 2) - (ImH / 2))
 
+			' The fallback image is stored on the item, so it stays after the first paint.
+			If Item.ItemImage Is Nothing Then Item.ItemImage = My.Resources.CueButton
+
 			If Item.Selected Then
 				' The glow extends 35% of the cell beyond the image on each side, and the image
 				' itself grows by a third of that margin.
@@ -155,7 +158,6 @@ Public Class HVListBox
 					g.DrawImage(Glow, ImX - A, ImY - AH, ImW + (A * 2), ImH + (AH * 2))
 				End Using
 
-				If Item.ItemImage Is Nothing Then Item.ItemImage = My.Resources.CueButton
 				g.DrawImage(Item.ItemImage, ImX - (A / 3), ImY - (AH / 3), ImW + ((A / 3) * 2), ImH + ((AH / 3) * 2))
 
 
@@ -176,8 +178,6 @@ Public Class HVListBox
 				F.Dispose()
 			Else
 
-				' The fallback image is stored on the item, so it stays after the first paint.
-				If Item.ItemImage Is Nothing Then Item.ItemImage = My.Resources.CueButton
 				g.DrawImage(Item.ItemImage, ImX, ImY, ImW, ImH)
 				Dim ms As SizeF = g.MeasureString(Item.Text, Me.Font)
 				Dim TextX As Single = IPX + ((W / 2) - (ms.Width / 2))
