@@ -45,9 +45,9 @@ Public Class xDrehCoder
             Dim v As Single = 100 / (maxR - minR) * deg
             If v < 0 Then v = 0
             If v > 100 Then v = 100
-            ' With 9 ticks the snap step is 100 / 9, about 11.1, so v is rounded to a multiple of
-            ' it.
-            Dim rastT As Single = 100 / TickCount
+            ' With 9 ticks there are 8 intervals, so the snap step is 100 / 8 = 12.5 and v is
+            ' rounded to the nearest drawn tick.
+            Dim rastT As Single = 100 / (TickCount - 1)
             If Raste Then v = Math.Round(v / rastT) * rastT
 
             Value = v
@@ -60,15 +60,15 @@ Public Class xDrehCoder
 
     Public Property RastIndex() As Integer
         Get
-            ' With 9 ticks and Value 50 this gives Int(4.5) = 4. Rounded to three places first, so
-            ' a set index (Value 100 / 9, 0.99999 ticks) reads back as 1, not 0.
-            Return Int(Math.Round(TickCount / 100 * Value, 3))
+            ' With 9 ticks and Value 50 this gives 4. Rounded to three places first, so a set
+            ' index whose Value is not exact in Single still reads back as that index.
+            Return Int(Math.Round((TickCount - 1) / 100 * Value, 3))
         End Get
         Set(ByVal value As Integer)
             If value < 0 Then value = 0
             If value > TickCount - 1 Then value = TickCount - 1
-            ' Index 8 with 9 ticks gives Value 100 / 9 * 8, about 88.9.
-            Me.Value = 100 / TickCount * value
+            ' Index 8 with 9 ticks gives Value 100, the last tick.
+            Me.Value = 100 / (TickCount - 1) * value
             Me.Refresh()
         End Set
     End Property

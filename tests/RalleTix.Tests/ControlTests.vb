@@ -36,14 +36,14 @@ Public Class ControlTests
         Assert.Contains("100", labels())
     End Sub
 
-    ' R3: dragging the knob to 45 degrees right of the top gives 75 %, snapped to the 100/9 grid.
+    ' R3: dragging the knob to 45 degrees right of the top gives 75 %, the seventh of nine ticks.
     <Fact>
     Public Sub R3_DrehCoderDragSetsSnappedValue()
         Dim d As New TDreh With {.Size = New Size(100, 100)}
         Dim reported As Single = -1
         AddHandler d.ChangedValue, Sub(s, v) reported = v
         d.Drag(Mouse(85, 15))
-        Assert.Equal(700.0F / 9, d.Value, 3)
+        Assert.Equal(75.0F, d.Value, 3)
         Assert.Equal(d.Value, reported)
     End Sub
 
@@ -187,7 +187,7 @@ Public Class ControlTests
         Assert.Equal(v0 + 7, f.Value) ' 20 * 50 / 143 = 7.0
     End Sub
 
-    ' Rule (R3): a set tick index reads back as that index.
+    ' Rule (R3): a set tick index reads back as that index; the last index is the last tick.
     <Fact>
     Public Sub DrehCoder_RastIndexReadsBackTheSetIndex()
         Dim d As New xDrehCoder With {.TickCount = 9}
@@ -195,6 +195,7 @@ Public Class ControlTests
             d.RastIndex = k
             Assert.Equal(k, d.RastIndex)
         Next
+        Assert.Equal(100.0F, d.Value, 3)
     End Sub
 
     ' Rule (R6): a repaint of the top strip draws no bar there; the bar stands at the bottom.
