@@ -89,7 +89,9 @@ Public Class dradatoOrbMenu
 
         If e.Y >= Headh Then
             Dim Font2 As New Font(Me.Font.FontFamily, Me.Font.Size * Scale)
-            Dim sizf As SizeF = Me.CreateGraphics.MeasureString("X", Font2)
+            Dim g As Graphics = Me.CreateGraphics
+            Dim sizf As SizeF = g.MeasureString("X", Font2)
+            g.Dispose() : Font2.Dispose()
             Dim h = sizf.Height + AbstandY
 
             Dim PosY As Single = e.Y - Headh
