@@ -84,7 +84,7 @@ Public Class DPR_RDM
 
 #End Region
 
-  Dim MEMORY(11000) As Byte
+  Dim MEMORY(16383) As Byte
   Private CardReady As Boolean
 
   ''' <summary>

@@ -111,6 +111,7 @@ Public Class NetworkUDPConnection
     End Sub
 
     Sub SendWithPort(ByVal Data() As Byte, ByVal OverPort As Integer)
+        If Not NetClient Is Nothing Then NetClient.EnableBroadcast = True
         Me.SendData(System.Net.IPAddress.Broadcast.ToString, Data, OverPort)
     End Sub
 
@@ -168,6 +169,7 @@ Public Class NetworkUDPConnection
         Dim StartTickTime As New TimeSpan(StartTime.Ticks)
 
         ' Siehe ob Daten vorhanden sind
+        If NetClient Is Nothing Then Return Nothing
         Do
             If NetClient.Available > 0 Then
                 ReDim b(NetClient.Available - 1)

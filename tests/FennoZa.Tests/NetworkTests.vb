@@ -137,7 +137,7 @@ Public Class NetworkTests
     End Sub
 
     ' F10: a UDP connection sends bytes and text to a receiving one (DataReceives); the reply
-    ' is taken with BeginReceive on a send-only connection.
+    ' is taken with BeginReceive on a send-only connection; a broadcast goes out.
     <Fact>
     Public Sub F10_UdpConnectionsSendAndReceive()
         Dim A As New NetworkUDPConnection(CtrlIP, "A", 6480, True)
@@ -157,6 +157,15 @@ Public Class NetworkTests
 
             B.Send(New Byte() {9, 8}, CtrlIP.ToString, 6480)
             Assert.Equal(New Byte() {9, 8}, A.BeginReceive(3))
+
+            ' A broadcast reaches a connection bound to any address; a closed one receives nothing.
+            Dim C As New NetworkUDPConnection(IPAddress.Any, "C", 6481, False)
+            AddHandler C.DataReceives, Sub(D) Got.Add("C" & D(0))
+            A.SendWithPort(New Byte() {7}, 6481)
+            WaitFor(Function() Got.Contains("C7"))
+            C.Close()
+            A.Close()
+            Assert.Null(A.BeginReceive(0))
         Finally
             A.Close()
             B.Close()
@@ -209,13 +218,15 @@ Public Class NetworkTests
         Assert.Equal(New Byte() {4, 0, 1, 0, 0}, Sent.Skip(23).Take(5))
     End Sub
 
-    ' F12: the DPR card (stand-in with a loop cable per line): DMX written to a line is read
-    ' back from its output and its input, display text and LEDs are kept, a pressed button and
-    ' a moved fader are reported by the card thread, and an RDM request with no device on the
-    ' wire ends without an answer.
+    ' F12: before the card opens, an LED is kept in memory. The DPR card (stand-in with a loop
+    ' cable per line): DMX written to a line is read back from its output and its input, display
+    ' text and LEDs are kept, a pressed button and a moved fader are reported by the card thread,
+    ' and an RDM request with no device on the wire ends without an answer.
     <Fact>
     Public Sub F12_DprCardDmxConsoleAndRdmWire()
         Dim Card As New DPR_RDM
+        Card.SetLED(7, DPR_RDM.CONST_LEDSTATES.LED_ON)
+        Assert.Equal(DPR_RDM.CONST_LEDSTATES.LED_ON, Card.TestPult_GetLed(7))
         Assert.True(Card.StartCommunication(True))
         Try
             Dim Pressed As Integer = -1, Moved As String = Nothing
