@@ -224,7 +224,8 @@ Public Class ExcelIO
                 nF.TempSubDeviceID = Val(CDBNull(Row.Item("SubDeviceID")))
                 nF.PatchID = CDBNull(Row.Item("PatchID"))
                 nF.Name = CDBNull(Row.Item("Fixturename"))
-                nF.DMXLine = CDBNull(Row.Item("Universe"))
+                ' The RDM sheet counts universes from 1, as ExportFixtureListToExcel_RDM writes them.
+                nF.DMXLine = CDBNull(Row.Item("Universe")) - 1
                 nF.DMXAddress = CDBNull(Row.Item("DMXAddress"))
                 nF.Description = CDBNull(Row.Item("Description"))
                 nF.Location = CDBNull(Row.Item("Location"))
@@ -270,8 +271,8 @@ Public Class ExcelIO
                         ' "FixtureName" still finds the column "Fixturename", because a lookup by
                         ' column name falls back to a case-insensitive match.
                         Row.Item("FixtureName") = Fix.Name
-                        ' Universe is written as DMXLine plus one here, while
-                        ' ExportFixtureListToExcel writes DMXLine as it is.
+                        ' Universe is written as DMXLine plus one here, and the RDM import takes the
+                        ' one off again, while ExportFixtureListToExcel writes DMXLine as it is.
                         Row.Item("Universe") = Fix.DMXLine + 1
                         Row.Item("DMXAddress") = Fix.DMXAddress
                         Row.Item("Description") = Fix.Description

@@ -7,13 +7,13 @@ Public Class TDayLightMath
 
     Public Shared ReadOnly Property ZeitSonnenAufgang As TimeSpan
         Get
-            Return SunSetTime
+            Return SunRiseTime
         End Get
     End Property
 
     Public Shared ReadOnly Property ZeitSonnenUntergang As TimeSpan
         Get
-            Return SunRiseTime
+            Return SunSetTime
         End Get
     End Property
 End Class
