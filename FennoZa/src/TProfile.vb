@@ -53,9 +53,11 @@ Public Class TProfile
     End Sub
 
     Public Function Clone() As Object
-        ' The buffer array is shared, so SetValue on the copy also changes the original. The GUID
-        ' is copied unchanged.
-        Return MemberwiseClone()
+        ' The copy gets its own buffer, so SetValue on it leaves the original alone. The GUID is
+        ' copied unchanged, because loading links profiles by GUID.
+        Dim C As TProfile = MemberwiseClone()
+        C.mBuffer = mBuffer.Clone
+        Return C
     End Function
 
     Public Overrides Function ToString() As String

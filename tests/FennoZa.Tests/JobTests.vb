@@ -58,6 +58,9 @@ Public Class JobTests
         Assert.Equal({"Dimmer", "Red"}, f.Parameters(0).Functions.Select(Function(x) x.Name).ToArray())
         Assert.Equal(3, f.Parameters(0).Functions(1).ChannelFine)
         Assert.Equal(99, f.Parameters(0).Functions(0).PreProfile.GetValue(10))
+        ' A copy of the fixture, as the patch makes, has profiles of its own.
+        CType(f.Clone, TFixture).Parameters(0).Functions(0).PreProfile.SetValue(10, 1)
+        Assert.Equal(99, f.Parameters(0).Functions(0).PreProfile.GetValue(10))
 
         Dim agg As New FileInfo(Path.Combine(d.FullName, "two.agg"))
         Dim fixes As New List(Of TFixture) From {MakeFixture("A", 0, 1, 1, 2), MakeFixture("B", 0, 4, 3, 4)}
