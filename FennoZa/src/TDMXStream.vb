@@ -200,7 +200,8 @@ Public Class TDMXStream
 		Dim strFilename As String = Filename.ToString
 		FStream = New System.IO.FileStream(strFilename, IO.FileMode.Open)
 
-		LastPosition = FindPositionInStream(Int(OnTime * 25))
+		' A start past the last record gives -1, and GetFrame then steps from the first record.
+		LastPosition = Math.Max(0, FindPositionInStream(Int(OnTime * 25)))
 		LastDMXData = Nothing
 		MustEnd = False
 	End Sub

@@ -160,14 +160,13 @@ Public Class TStreamSequence
 			FadeMath.wdsInPlaying = True
 		Else
 			' While not playing, the buffer is replaced with a zeroed 65536-byte array on
-			' every clock, and any audio that has not stopped is disposed.
+			' every clock, and any audio that has not stopped is stopped. It stays loaded, so a
+			' later play starts it again.
 			FadeMath.memWDSStreamBuffer = New Byte(65535) {}
 			FadeMath.wdsInPlaying = False
 
 			If (objAudio IsNot Nothing) AndAlso objAudio.SongState <> BassAudioStream.SongPlayState.Song_Stop Then
 				objAudio.StopSong()
-				objAudio.Dispose()
-				objAudio = Nothing
 			End If
 
 		End If

@@ -178,8 +178,9 @@ Public Class StreamTests
     End Sub
 
     ' F23: a .wds opened as a stream sequence takes its header, and playing it puts the recorded
-    ' value on the function (the full frame at 1.04 s); stopping ends playback. The stream player,
-    ' sent back by more than a second, gives the frame at the new position (512 channels at 0 ms).
+    ' value on the function (the full frame at 1.04 s); stopping ends playback, and playing again
+    ' plays the audio again. The stream player, sent back by more than a second, gives the frame
+    ' at the new position (512 channels at 0 ms).
     <Fact>
     Public Sub F23_WdsPlayback_GivesRecordedValues()
         Dim d = TempDir(), p = Rig()
@@ -194,6 +195,12 @@ Public Class StreamTests
         Assert.Equal(200 * 256, p.FadeMath.GetValue(1.04, p.ChannelList.PFunction(5)).Center)
         sq.StopSequence(2, p.ChannelList, p.FadeMath, False)
         Assert.Equal(TSequencePlayingState.PS_Stop, sq.State)
+        sq.Clock(2.1, p.FadeMath, p.ChannelList)
+        sq.PlaySequence(3, 0, p.ChannelList, False)
+        sq.Clock(4, p.FadeMath, p.ChannelList)
+        Dim L, R As Single
+        sq.GetAudio_VUPegel(L, R)
+        Assert.True(L > 0)
         sq.Dispose()
         Dim pl As New TWDS_StreamPlayer
         Assert.True(pl.OpenStream(wds))
@@ -205,7 +212,8 @@ Public Class StreamTests
     End Sub
 
     ' F24: a recorded DMX stream (frames 0-9, 521-byte records) is trimmed left at 0.12 s
-    ' (renumbered from 0) and right at 0.08 s, and plays back frame by frame.
+    ' (renumbered from 0) and right at 0.08 s, and plays back frame by frame, also when play
+    ' begins past its end.
     <Fact>
     Public Sub F24_DmxStream_RecordTrimPlay()
         Dim d = TempDir()
@@ -228,6 +236,9 @@ Public Class StreamTests
         s.EndPlay()
         Assert.True(s.RightTrimStream(f, 0.08))
         Assert.Equal(3 * 521, New FileInfo(f.FullName).Length)
+        s.BeginPlay(f, 1)
+        Assert.Equal(CByte(50), s.GetFrame(2)(1))
+        s.EndPlay()
         d.Delete(True)
     End Sub
 
