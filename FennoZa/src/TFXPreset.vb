@@ -100,7 +100,7 @@ Public Class TFXPreset
     End Sub
 
     ''' <summary>
-    ''' Returns normally even when writing fails.
+    ''' A failed write is passed on to the caller.
     ''' </summary>
     Public Sub Save(ByVal [File] As IO.FileInfo)
         Dim d As New XmlDocument()
@@ -115,7 +115,7 @@ Public Class TFXPreset
             d.AppendChild(xmlroot)
             d.Save(File.FullName)
         Catch ex As Exception
-
+            Throw
         Finally
             d = Nothing
         End Try

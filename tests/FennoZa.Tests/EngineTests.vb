@@ -290,7 +290,7 @@ Public Class EngineTests
     End Sub
 
     ' F37: an FX preset sampled from a scene spreads its items over a selection, survives save/load
-    ' and draws a thumbnail.
+    ' (a save into a missing folder fails) and draws a thumbnail.
     <Fact>
     Public Sub F37_FXPreset_CreateComputeSaveLoad()
         Dim fx As New TFXPreset
@@ -298,6 +298,7 @@ Public Class EngineTests
         Dim d = TempDir()
         Dim f As New FileInfo(Path.Combine(d.FullName, "Wave.xml"))
         fx.Save(f)
+        Assert.ThrowsAny(Of Exception)(Sub() fx.Save(New FileInfo(Path.Combine(d.FullName, "missing", "Wave.xml"))))
         Dim fx2 As New TFXPreset
         fx2.Load(f)
         Assert.Equal("Wave", fx2.Name)
