@@ -590,7 +590,7 @@ Public Class frmDayplan
     Private Sub Quantize()
         For Each TDI As TDayplanItem In AktDayplan.Items
             If TDI.Selected = True Then
-                Dim Sek As Double = TimeCode.ToSeconds(TDI.StartBy, 5)
+                Dim Sek As Double = TimeCode.ToSeconds(TDI.StartBy, 25)
                 If Sek + TDI.Lenght > 86400 Then 'nicht größer als 24h
                     Sek = 86400 - TDI.Lenght - 5
                 End If

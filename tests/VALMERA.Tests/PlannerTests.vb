@@ -123,6 +123,10 @@ Public Class PlannerTests
         Mouse(f, "OnMouseMove", New Point(At(f, 36010).X + 7, At(f, 36010).Y + CInt(Math.Ceiling(Draw(f).Height / 24))))
         Mouse(f, "OnMouseUp", At(f, 36010))
         Assert.Equal(New TimeCode(Int(Int(39600 + 7 * 3600 / Draw(f).Width) / 5) * 5, 25).ToString, dp.Items(0).StartBy)
+        ' A start with frames (25 a second) snaps down too.
+        dp.Items(0).StartBy = "20:00:04:20"
+        Mouse(f, "OnMouseUp", At(f, 36010))
+        Assert.Equal("20:00:00", dp.Items(0).StartBy)
     End Sub
 
     <Fact>
