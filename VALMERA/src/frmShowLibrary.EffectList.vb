@@ -11,9 +11,9 @@ Partial Public Class frmShowLibrary
 
         For Each it As ListViewItem In ListView1.SelectedItems
             If TypeOf (it.Tag) Is TWPSEffectGroups Then
-                If Not LastItem Is Nothing Then
-                    If TypeOf (LastItem.Tag) Is TWPSEffectGroups Then 'Ablegemine
-                        Dim CurrentG As TWPSEffectGroups = LastItem.Tag
+                If Not it Is Nothing Then
+                    If TypeOf (it.Tag) Is TWPSEffectGroups Then 'Ablegemine
+                        Dim CurrentG As TWPSEffectGroups = it.Tag
 
                         If HasGroupAnyEffect(CurrentG) Or CurrentG.ChildGroups.Count > 0 Then
                             If MsgBox("The group folder is not empty! Please delete the content first.", MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub

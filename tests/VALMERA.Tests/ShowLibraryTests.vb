@@ -98,14 +98,18 @@ Public Class ShowLibraryTests
         Click("RenameToolStripMenuItem_Click")
         Assert.Equal("Valves", C.Name)
 
+        ' Both selected groups (C clicked last, and G) are deleted; H, not selected, stays.
+        Dim H As New TWPSEffectGroups With {.Name = "H", .Parent = Root()}
+        Root.ChildGroups.Add(H)
+        SelectItem(C)
+        SL.ListView1.Items.Cast(Of ListViewItem).First(Function(x) x.Tag Is G).Selected = True
         Program.Answers("MessageBoxForm") = DialogResult.Yes
         Try
             Click("DeleteToolStripMenuItem_Click")
         Finally
             Program.Answers("MessageBoxForm") = DialogResult.No
         End Try
-        Assert.DoesNotContain(C, Root.ChildGroups)
-        Assert.Contains(G, Root.ChildGroups)
+        Assert.Equal({H}, Root.ChildGroups)
     End Sub
 
     <Fact>
