@@ -282,9 +282,9 @@ Public Class TEngine
 
 		Dim listOk As New List(Of FennoZa.TFixture)
 		For Each g In listTempFixtures
-			If g.FullFilename <> "" Then
-				' FullFilename must contain "library" (in any case); the text after its first
-				' occurrence keeps its case and is appended to LibPath.
+			If InStr(g.FullFilename, "library", CompareMethod.Text) > 0 Then
+				' Only a FullFilename containing "library" (in any case) is imported again; the
+				' text after its first occurrence keeps its case and is appended to LibPath.
 				Dim filenameshort() As String = Split(g.FullFilename, "library", -1, CompareMethod.Text)
 				Dim path As String = My.Settings.LibPath & filenameshort(1)
 				Dim newf As FennoZa.TFixture = FennoZa.FileIO.ImportFixture(New IO.FileInfo(path), 0)

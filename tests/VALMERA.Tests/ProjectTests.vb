@@ -3,7 +3,8 @@ Public Class ProjectTests
 
     ''' <summary>
     ''' A project patched from the shipped library (mixed-case folders and files) opens again with
-    ''' no message box: each fixture file is found and imported again.
+    ''' no message box: each fixture file is found and imported again. It does so too when its
+    ''' fixture file lies outside the library.
     ''' </summary>
     <Fact>
     Public Sub P2_NewProjectIsWrittenAndOpensAgain()
@@ -18,6 +19,11 @@ Public Class ProjectTests
         Assert.Equal(0, ProjectJobTests.CountMessageBoxes(DialogResult.OK, Sub() Assert.True(Common.Project_Open(Name))))
         Assert.Equal(Path.Combine(VALMERA.My.Settings.ProjectPath, Name), Common.AktProjectPath.FullName)
         Assert.Equal("Pump", ENGINE.CHANNELLIST.ListPatchedFixtures.Single.Name)
+
+        ' A fixture file from outside the library is not imported again; the load goes on.
+        ENGINE.CHANNELLIST.ListPatchedFixtures.Single.FullFilename = Path.Combine(Path.GetTempPath(), "Pump.snf")
+        Assert.True(Common.Project_Save())
+        Assert.Equal(0, ProjectJobTests.CountMessageBoxes(DialogResult.OK, Sub() Assert.True(Common.Project_Open(Name))))
     End Sub
 
 End Class
