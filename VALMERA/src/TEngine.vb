@@ -464,7 +464,6 @@ Public Class TEngine
 		' Resetting the flags lets MainThread_Start run again.
 		_ThreadIsRunning = False
 		_ThreadPause = False
-		_ThreadEnd = False
 	End Sub
 
 	Private Sub PollThread()

@@ -146,6 +146,11 @@ Public Class ProjectJobTests
             Assert.True(Program.MainForm.IsDisposed)
             WaitFor(Function() c.GetDmxValue(5) = 0)
             Assert.Null(eng.CHANNELLIST)
+            ' The poll thread ends after at most one more poll.
+            Threading.Thread.Sleep(1500)
+            Dim polls As Integer = c.PacketCount(WecsController.WecsControllerStandIn.Poll)
+            Threading.Thread.Sleep(2500)
+            Assert.Equal(polls, c.PacketCount(WecsController.WecsControllerStandIn.Poll))
         Finally
             c.Stop()
             VALMERA.My.Settings.WECS_LocalIP = oldLocal
