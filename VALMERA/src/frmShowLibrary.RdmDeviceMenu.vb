@@ -126,6 +126,8 @@ Partial Public Class frmShowLibrary
     Private Sub TV1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles TV1.MouseUp
 
         If e.Button = MouseButtons.Right Then
+            Dim hitNode As TreeNode = TV1.GetNodeAt(e.X, e.Y)
+            If hitNode IsNot Nothing Then TV1.SelectedNode = hitNode
             If TV1.SelectedNode Is Nothing Then
                 Exit Sub
             End If

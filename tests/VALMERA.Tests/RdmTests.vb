@@ -55,6 +55,13 @@ Public Class RdmTests
         lib1.TabControl2.SelectedIndex = 0
         Assert.Equal(3, lib1.TV1.Nodes.Count)
 
+        ' A right click selects the device under the pointer for its menu.
+        Dim last As TreeNode = lib1.TV1.Nodes(2)
+        lib1.TV1.SelectedNode = lib1.TV1.Nodes(0)
+        lib1.TV1.GetType.GetMethod("OnMouseUp", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(lib1.TV1, {New MouseEventArgs(MouseButtons.Right, 1, last.Bounds.X + 2, last.Bounds.Y + 2, 0)})
+        lib1.CM2.Close()
+        Assert.Same(last, lib1.TV1.SelectedNode)
+
         ' Identify the selected device, then all off.
         lib1.TV1.SelectedNode = lib1.TV1.Nodes.Cast(Of TreeNode).First(Function(n) n.Tag Is pump)
         Click(lib1.btnIdentifyOn)
