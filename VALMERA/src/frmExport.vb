@@ -130,10 +130,7 @@ Public Class frmExport
         System.Threading.Thread.Sleep(2000)
 
         'export all
-        Dim dtempFolder As DirectoryInfo = ExportToTempFolder()
-        dtempFolder.Refresh()
-
-        Dim FileList() As FileInfo = dtempFolder.GetFiles()
+        Dim dtempFolder As DirectoryInfo = Nothing
         Dim ErrorList As New List(Of String)
 
         Debug.Print("DEBUG: FTP-Upload START")
@@ -141,6 +138,10 @@ Public Class frmExport
         'upload to WECS II
 
         Try
+            dtempFolder = ExportToTempFolder()
+            dtempFolder.Refresh()
+
+            Dim FileList() As FileInfo = dtempFolder.GetFiles()
             Windows.Forms.Cursor.Current = Cursors.WaitCursor
 
             For Each fInfo As FileInfo In FileList
@@ -153,6 +154,7 @@ Public Class frmExport
                     Dim ftpTransfer As New FTPTransfer
                     ftpTransfer.Upload("ftp://" & Common.ENGINE.Network.AvaiableWECS_IP.ToString & "/sdcard/" & fInfo.Name, fInfo)
                 Catch ex As Exception
+                    ErrorList.Add(fInfo.Name & ": " & ex.Message)
                     Me.ProgressLabel.Invoke(delegateWriteProgress, "Uploading error:" & ex.Message.ToString)
                     Debug.Print(ex.Message)
                 End Try
@@ -198,7 +200,10 @@ Public Class frmExport
                 MsgBox(msg, MsgBoxStyle.Critical Or MsgBoxStyle.Information)
             End If
 
-
+        Catch ex As Exception
+            Windows.Forms.Cursor.Current = Cursors.Default
+            MsgBox(ex.Message, MsgBoxStyle.Critical)
+        Finally
             Params.Clear()
 
             If send_timeplaner = True Then
@@ -211,11 +216,7 @@ Public Class frmExport
                                                              Params)
             End If
 
-        Catch ex As Exception
-            Windows.Forms.Cursor.Current = Cursors.Default
-            MsgBox(ex.Message, MsgBoxStyle.Critical)
-        Finally
-            dtempFolder.Delete(True)
+            If dtempFolder IsNot Nothing Then dtempFolder.Delete(True)
         End Try
 
         'close progress bar

@@ -124,6 +124,23 @@ Public Class ExportTests
             Dim Log As String = String.Join(vbLf, Wecs.GetLog())
             Dim Off As Integer = Log.LastIndexOf("TIMEPLANER 0"), Abort As Integer = Log.IndexOf("ABORT", Math.Max(Off, 0))
             Assert.True(0 <= Off AndAlso Off < Abort AndAlso Abort < Log.IndexOf("TIMEPLANER 2", Abort))
+
+            ' A file the server refuses (a folder has its name) is reported; a refused flag file
+            ' ends the upload; either way the timeplaner is switched back on. (Under Mono a second
+            ' upload from the same dialog waits for ever on its first Invoke: a new dialog each.)
+            For Each n As String In {"song.mp3", "ftp.png"}
+                File.Delete(Path.Combine(Sd.FullName, n))
+                Directory.CreateDirectory(Path.Combine(Sd.FullName, n))
+                WaitFor(Function() ENGINE.Network.WECS_TIMEPLANER_ENABLED, 15)
+                frm.Close()
+                frm = New frmExport
+                frm.Show()
+                Click(frm, "btnSelAll_Click")
+                Click(frm, "btnExportOverNetwork_Click")
+                WaitFor(Function() Not Wecs.TimePlanerEnabled, 15)
+                WaitFor(Function() Wecs.TimePlanerEnabled AndAlso frm.btnExportOverNetwork.Enabled, 60)
+                Assert.NotEqual("Finish Uploading Ready!", frm.ProgressLabel.Text)
+            Next
         Finally
             frm.Close()
             Ftp.Kill()
