@@ -183,6 +183,7 @@ Public Class StreamTests
     ' at the new position (512 channels at 0 ms).
     <Fact>
     Public Sub F23_WdsPlayback_GivesRecordedValues()
+        BassAudio.Initialize(IntPtr.Zero) ' as the program does at start; False when already done
         Dim d = TempDir(), p = Rig()
         Dim wds = Export(d)
         Dim sq As New TStreamSequence
@@ -198,6 +199,7 @@ Public Class StreamTests
         sq.Clock(2.1, p.FadeMath, p.ChannelList)
         sq.PlaySequence(3, 0, p.ChannelList, False)
         sq.Clock(4, p.FadeMath, p.ChannelList)
+        Threading.Thread.Sleep(200) ' the level is measured over the 20 ms before the playing position
         Dim L, R As Single
         sq.GetAudio_VUPegel(L, R)
         Assert.True(L > 0)
