@@ -11,30 +11,26 @@ Partial Public Class frmShowLibrary
 
         For Each it As ListViewItem In ListView1.SelectedItems
             If TypeOf (it.Tag) Is TWPSEffectGroups Then
-                If Not it Is Nothing Then
-                    If TypeOf (it.Tag) Is TWPSEffectGroups Then 'Ablegemine
-                        Dim CurrentG As TWPSEffectGroups = it.Tag
+                Dim CurrentG As TWPSEffectGroups = it.Tag
 
-                        If HasGroupAnyEffect(CurrentG) Or CurrentG.ChildGroups.Count > 0 Then
-                            If MsgBox("The group folder is not empty! Please delete the content first.", MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
-                        End If
-
-                        Dim newParent As TWPSEffectGroups = CurrentG.Parent
-                        newParent.ChildGroups.Remove(CurrentG)
-                        'Effekt löschen
-                        Dim lstEffectsToRemove = New List(Of TBaseEffect)
-                        ' Matching effects are gathered first and removed afterwards, so the
-                        ' collection is not changed while it is being enumerated.
-                        For Each effect In PROJECT.Effects
-                            If effect.ParentGUID = CurrentG.GUID Then
-                                lstEffectsToRemove.Add(effect)
-                            End If
-                        Next
-                        For Each effect In lstEffectsToRemove
-                            PROJECT.Effects.Remove(effect)
-                        Next
-                    End If
+                If HasGroupAnyEffect(CurrentG) Or CurrentG.ChildGroups.Count > 0 Then
+                    If MsgBox("The group folder is not empty! Please delete the content first.", MsgBoxStyle.Question) <> MsgBoxResult.Yes Then Exit Sub
                 End If
+
+                Dim newParent As TWPSEffectGroups = CurrentG.Parent
+                newParent.ChildGroups.Remove(CurrentG)
+                'Effekt löschen
+                Dim lstEffectsToRemove = New List(Of TBaseEffect)
+                ' Matching effects are gathered first and removed afterwards, so the
+                ' collection is not changed while it is being enumerated.
+                For Each effect In PROJECT.Effects
+                    If effect.ParentGUID = CurrentG.GUID Then
+                        lstEffectsToRemove.Add(effect)
+                    End If
+                Next
+                For Each effect In lstEffectsToRemove
+                    PROJECT.Effects.Remove(effect)
+                Next
             Else
                 Dim CurrentE As TBaseEffect = it.Tag
                 Dim IsSuccess As Boolean = True
